@@ -1,0 +1,8 @@
+Imports PrideTor
+
+Partial Friend Class ThisApp
+    '//----------------------------------------------------------------------------------------------------
+    Friend Class Globals
+
+    End Class
+End Class
