@@ -1,5 +1,5 @@
-Imports VBOffice
-Imports VBOfficeLicense
+Imports ReplyAll.PrideTor
+Imports ReplyAll.PrideTorLicense
 
 ''' <summary>
 ''' Creates the ClickHandler on first access and returns the same instance afterwards.
@@ -59,7 +59,7 @@ Friend Class Application
             ' with one.
             path = path & "ReplyAll Dokumentation.pdf"
 
-            VBOffice.Process.OpenFile(path, ProcessWindowStyle.Normal)
+            PrideTor.Process.OpenFile(path, ProcessWindowStyle.Normal)
         Catch ex As Exception
             Log.WriteMsg(ex)
             MsgBox(ex.Message)
@@ -97,7 +97,7 @@ Friend Class Application
     ''' 2) After Outlook windows
     ''' </summary>
     Friend Sub InitAfterOutlookWindows()
-        ThisApp.AppError(False)
+        Dim locked As Boolean = ThisApp.AppError(False)
     End Sub
 #End Region
 

@@ -246,7 +246,7 @@ Friend Class ButtonList
     ''' <summary>
     ''' The index is 1-based. Past the end, Nothing is returned.
     ''' </summary>
-    Friend ReadOnly Property Item(ByVal index As Integer) As Button
+    Default Friend ReadOnly Property Item(ByVal index As Integer) As Button
         Get
             If _List.Count >= index Then
                 Return CType(_List.Item(index), Button)
@@ -254,7 +254,7 @@ Friend Class ButtonList
         End Get
     End Property
 
-    Friend ReadOnly Property Item(ByVal key As String) As Button
+    Default Friend ReadOnly Property Item(ByVal key As String) As Button
         Get
             If _List.Contains(key) Then
                 Return CType(_List.Item(key), Button)

@@ -713,7 +713,6 @@ Partial Class PrideTor
     End Class
     Partial Class Dimdo
         Friend Const USERPROP_GUID As String = "{00020329-0000-0000-C000-000000000046}"
-        Friend Const PropDoesNotExist As Integer = CType(-2147221233, Integer) '0x8004010F 
         Private Shared _LogoffSession As Boolean = False
         ''' <summary>
         ''' Calls Cleanup and drops the shared MAPIUtils, so the next user must create a new one;

@@ -1245,8 +1245,7 @@ Partial Class PrideTor
                 'Name um einen Eintrag zu lesen, ist der Eintrag nicht vorhanden wird nichts geliefert
                 Friend Shared Function GetValue(ByVal Name As String) As Object
                     Dim rkey As RegistryKey
-                    ' Opened read-only; this class only reads, so the subkey must be written
-                    ' elsewhere, e.g. with CurrentUser.SetValue and this SubKey.
+                    ' Opened read-only; SetValue creates the subkey on first write.
                     rkey = Key.OpenSubKey(SubKey)
                     If rkey IsNot Nothing Then
                         Return rkey.GetValue(Name, Nothing)
@@ -1266,6 +1265,14 @@ Partial Class PrideTor
                         Return String.Empty
                     End If
                 End Function
+
+                Friend Shared Sub SetValue(ByVal Name As String, ByVal Value As Object)
+                    Dim rkey As RegistryKey
+                    rkey = Key.CreateSubKey(SubKey)
+                    If rkey IsNot Nothing Then
+                        rkey.SetValue(Name, Value)
+                    End If
+                End Sub
 
             End Class
         End Class

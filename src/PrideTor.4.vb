@@ -620,6 +620,14 @@ Partial Friend Class PrideTor
     ''' <summary>
     ''' Exposes the grid controls of a form, typed as plain Controls.
     ''' </summary>
+    Friend Interface ISerialize
+
+        Property Changed As Boolean
+        Property Delimiter As String
+        Sub Clear()
+
+    End Interface
+
     Friend Interface IFormSize
 
         ReadOnly Property FlexGrids As Windows.Forms.Control()

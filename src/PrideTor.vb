@@ -860,7 +860,7 @@ Partial Friend Class PrideTor
       ''' result is False on every path.
       ''' </summary>
       Friend Shared Function Start(FullName As String) As Boolean
-         Dim p As Process
+         Dim p As System.Diagnostics.Process
          Try
             If Exists(FullName) Then p = System.Diagnostics.Process.Start(FullName)
          Catch ex As Exception

@@ -1,7 +1,7 @@
 Option Explicit On
 Option Infer Off
 
-Imports PrideTor
+Imports ReplyAll.PrideTor
 
 Friend Class PrideTorLicense
 

@@ -2,7 +2,7 @@ Option Explicit On
 
 Imports Outlook = Microsoft.Office.Interop.Outlook
 Imports Office = Microsoft.Office.Core
-Imports PrideTorMenu
+Imports ReplyAll.PrideTorMenu
 Imports Extensibility
 Imports C1.Win.C1FlexGrid
 Imports System.Runtime.InteropServices

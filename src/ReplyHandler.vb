@@ -1,8 +1,8 @@
 Imports System.Windows.Forms
 Imports Microsoft.VisualBasic
 Imports Microsoft.Office.Interop
-Imports VBOfficeLicense
-Imports Log = VBOffice.Log
+Imports ReplyAll.PrideTorLicense
+Imports Log = ReplyAll.PrideTor.Log
 Partial Friend Class ReplyHandler
     Implements IDisposable
 
@@ -96,21 +96,21 @@ Partial Friend Class ReplyHandler
         Dim oli As Outlook.Inspector
         ' Before version 15 only the inspector is used. From 15 on, if the active window is an
         ' explorer, its first selected item is taken as the reply.
-        If VBOffice.Outlook.Version < 15 Then
+        If PrideTor.Outlook.Version < 15 Then
             ' Antwort im Inspector Modus
-            oli = VBOffice.Outlook.MsOutlook.ActiveInspector
+            oli = PrideTor.Outlook.MsOutlook.ActiveInspector
             If oli IsNot Nothing Then
                 _Reply = oli.CurrentItem
             End If
         Else
-            If TypeOf VBOffice.Outlook.MsOutlook.ActiveWindow Is Outlook.Inspector Then
-                oli = VBOffice.Outlook.MsOutlook.ActiveInspector
+            If TypeOf PrideTor.Outlook.MsOutlook.ActiveWindow Is Outlook.Inspector Then
+                oli = PrideTor.Outlook.MsOutlook.ActiveInspector
                 If oli IsNot Nothing Then
                     _Reply = oli.CurrentItem
                 End If
             Else
 
-                olx = VBOffice.Outlook.MsOutlook.ActiveExplorer
+                olx = PrideTor.Outlook.MsOutlook.ActiveExplorer
                 If olx.Selection.Count > 0 Then
                     _Reply = olx.Selection.Item(1)
                 End If
@@ -135,12 +135,12 @@ Partial Friend Class ReplyHandler
         ' A button click reads the first selected item of an explorer or the current item of
         ' another window. Otherwise the item passed to the constructor is used.
         If _CalledByButtonClick = True Then
-            If VBOffice.Outlook.MsOutlook IsNot Nothing Then
-                Win = VBOffice.Outlook.MsOutlook.ActiveWindow
+            If PrideTor.Outlook.MsOutlook IsNot Nothing Then
+                Win = PrideTor.Outlook.MsOutlook.ActiveWindow
             End If
             If Win IsNot Nothing Then
                 If TypeOf Win Is Outlook.Explorer Then
-                    sel = VBOffice.Outlook.GetExplorerSelection(Win)
+                    sel = PrideTor.Outlook.GetExplorerSelection(Win)
                     If sel IsNot Nothing Then
                         If sel.Count <> 0 Then
                             _Item = sel.Item(1)
@@ -156,7 +156,7 @@ Partial Friend Class ReplyHandler
         If _Item IsNot Nothing Then
 
 
-            Dim mx As Object = VBOffice.Dimdo.CreateSafeObject(_Item)
+            Dim mx As Object = PrideTor.Dimdo.CreateSafeObject(_Item)
             tmp = mx.Recipients
             If TypeOf _Item Is Outlook.MailItem Then mi = _Item
             R = New Recipient
@@ -442,4 +442,9 @@ Partial Friend Class ReplyHandler
         Dispose(True)
         GC.SuppressFinalize(Me)
     End Sub
+
+    Friend Interface ReplyDialog
+        Sub Display(ByVal rh As ReplyHandler, ByRef Cancel As Boolean)
+        Sub Display(ByVal rh As ReplyHandler, ByRef ReSend As Boolean, ByRef Cancel As Boolean)
+    End Interface
 End Class

@@ -17,8 +17,8 @@ Partial Class PrideTor
         Private _ExchangePresent As Boolean
         Private _olConnectMode As OL2003ConnectionMode
         Private _rdSession As Redemption.RDOSession = Nothing
-        Private _MsOutlookApp As Outlook.Application = Nothing
-        Private _MsOutlookNs As Outlook.NameSpace = Nothing
+        Private _MsOutlookApp As Microsoft.Office.Interop.Outlook.Application = Nothing
+        Private _MsOutlookNs As Microsoft.Office.Interop.Outlook.NameSpace = Nothing
 
     End Class
 End Class

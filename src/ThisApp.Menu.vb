@@ -1,8 +1,8 @@
 Imports System
 Imports Microsoft.Office.Core
-Imports PrideTor
-Imports PrideTor.Outlook
-Imports PrideTorMenu
+Imports ReplyAll.PrideTor
+Imports ReplyAll.PrideTor.Outlook
+Imports ReplyAll.PrideTorMenu
 
 Partial Friend Class ThisApp
     '//----------------------------------------------------------------------------------------------------

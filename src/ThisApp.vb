@@ -2,7 +2,7 @@
 
 Imports System
 Imports Microsoft.Office.Core
-Imports PrideTor
+Imports ReplyAll.PrideTor
 
 #End Region
 
@@ -201,7 +201,7 @@ Partial Friend Class ThisApp
             End Try
 
         End Sub
-        Friend Sub Activate(ByVal FirstActivation As Boolean) Implements IOutlookWindow.Activate
+        Friend Sub Activate(ByVal FirstActivation As Boolean)
 
             Try
                 InvalidateControls()
@@ -217,14 +217,14 @@ Partial Friend Class ThisApp
             End Try
 
         End Sub
-        Friend Sub Deactivate() Implements IOutlookWindow.Deactivate
+        Friend Sub Deactivate()
 
             Try
             Catch ex As Exception
             End Try
 
         End Sub
-        Friend Sub Close() Implements IOutlookWindow.Close
+        Friend Sub Close()
 
             Try
                 ' Clearing the WithEvents field also detaches the SelectionChange handler.
@@ -295,16 +295,16 @@ Partial Friend Class ThisApp
             End Try
 
         End Sub
-        Friend Sub Activate(ByVal FirstActivation As Boolean) Implements IOutlookWindow.Activate
+        Friend Sub Activate(ByVal FirstActivation As Boolean)
             Try
                 InvalidateControls()
             Catch ex As Exception
                 PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
-        Friend Sub Deactivate() Implements IOutlookWindow.Deactivate
+        Friend Sub Deactivate()
         End Sub
-        Friend Sub Close() Implements IOutlookWindow.Close
+        Friend Sub Close()
             Try
                 If Not _Item Is Nothing Then
                     ' The item is disposed before the reference is dropped, and it must implement

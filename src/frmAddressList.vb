@@ -1,9 +1,9 @@
 #Region "Imports"
 Imports System.Runtime.InteropServices
-Imports PrideTor
-Imports PrideTor.Language
-Imports PrideTorFlexGrid
-Imports PrideTor.ControlsTT
+Imports ReplyAll.PrideTor
+Imports ReplyAll.PrideTor.Language
+Imports ReplyAll.PrideTorFlexGrid
+Imports ReplyAll.PrideTor.ControlsTT
 Imports System.Resources
 Imports System.Windows.Forms
 Imports C1.Win.C1FlexGrid.Classic

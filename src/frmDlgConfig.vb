@@ -1,4 +1,4 @@
-Imports PrideTor
+Imports ReplyAll.PrideTor
 
 Partial Friend Class frmDlgConfig
     Implements PrideTor.IControlResource

@@ -327,7 +327,7 @@ Friend Class frmOption
 
             sett = ThisApp.Settings
 
-            If LicenseManagement.IsDemoExpiredOrLocked() Then
+            If PrideTorLicense.License.IsDemoExpiredOrLocked() Then
                 disableAll = True
             End If
 

@@ -1,8 +1,8 @@
 Imports System.Windows.Forms
-Imports PrideTor
+Imports ReplyAll.PrideTor
 Imports C1.Win.C1FlexGrid
 Imports C1.Win.C1FlexGrid.Classic
-Imports PrideTorFlexGrid
+Imports ReplyAll.PrideTorFlexGrid
 Imports ReplyAll.Settings
 
 Friend Class frmReplyAdrList
@@ -39,7 +39,7 @@ Friend Class frmReplyAdrList
         End Try
     End Sub
 
-    Friend Overloads Sub Display(ByVal rh As ReplyHandler, ByRef Cancel As Boolean)
+    Friend Overloads Sub Display(ByVal rh As ReplyHandler, ByRef Cancel As Boolean) Implements ReplyHandler.ReplyDialog.Display
         Display(rh, False, Cancel)
     End Sub
 
@@ -48,7 +48,7 @@ Friend Class frmReplyAdrList
     ''' returns at once with Cancel set, and the Finally clears the flag even if showing the dialog
     ''' throws.
     ''' </summary>
-    Friend Overloads Sub Display(ByVal rh As ReplyHandler, ByRef ReSend As Boolean, ByRef Cancel As Boolean)
+    Friend Overloads Sub Display(ByVal rh As ReplyHandler, ByRef ReSend As Boolean, ByRef Cancel As Boolean) Implements ReplyHandler.ReplyDialog.Display
         Static disp_in_progress As Boolean
 
         If disp_in_progress Then
