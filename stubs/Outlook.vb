@@ -1304,7 +1304,8 @@ Namespace Microsoft.Office.Interop.Outlook.Impl
                         item.SenderEmailAddress = r.Address
                     Case "to" : item.To = value
                     Case "cc" : item.CC = value
-                    Case "bcc" : item.BCC = value
+                    Case "bcc"
+                        ' A received mail carries no Bcc recipients: the line only says who got it hidden.
                     Case "replyto" : For Each part In value.Split(";"c)
                             If part.Trim() <> "" Then item.ReplyRecipients.Add(part)
                         Next

@@ -1,0 +1,94 @@
+Imports Microsoft.Office.Interop
+Imports C1.Win.C1FlexGrid.Classic
+
+''' <summary>The ReplyAll job: the dialog before a reply to all and the recipients it leaves.</summary>
+Friend Class ReplyTests
+
+    Private Shared Function Mail(ByVal host As Outlook.Application, ByVal subject As String) As Outlook.MailItem
+        For Each item In host.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).Items
+            If item.Subject = subject Then Return item
+        Next
+        Return Nothing
+    End Function
+
+    <Test()>
+    Shared Sub ReplyAllKeepsOnlyTheCheckedRecipients()
+        Dim addin As Connect = Nothing
+        Dim host = StartTests.StartHost(addin)
+        Try
+            ThisApp.Settings.DisplayAddressList = True
+            ThisApp.Settings.Write()
+            host.ActiveExplorer.SelectItems(Mail(host, "Project meeting on Monday"))
+            Dim shown As Boolean
+            Ui.WhenShown(Of frmReplyAdrList)(Function(f)
+                                                 Dim fg = CType(f.Controls.Find("fg", True)(0), C1FlexGridClassic)
+                                                 If fg.Rows <= fg.FixedRows Then Return Ui.Activate(f)
+                                                 Dim r = fg.FindRow("Jan Koch", 0, 3, False)
+                                                 fg.Cell(CellPropertySettings.flexcpChecked, r, 2) = CellCheckedSettings.flexUnchecked
+                                                 shown = Ui.Click(f, "cmdReplySelection")
+                                                 Return True
+                                             End Function)
+            Dim cancel As Boolean
+            addin.MsoButtonClick(New Ui.RibbonControl("ReplyAll"), cancel)
+            IsTrue(shown, "address-list dialog shown")
+            IsTrue(cancel, "the add-in makes the reply itself")
+            IsTrue(Ui.WaitFor(Function() host.ActiveInspector IsNot Nothing), "reply shown")
+            Dim reply = host.ActiveInspector.CurrentItem
+            AreEqual("Tom Brown <tom.brown@partner.example.org>; Lisa Meyer <lisa.meyer@example.com>; Team <team@example.com>", RecipientList(reply), "recipients left")
+        Finally
+            addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
+        End Try
+    End Sub
+
+    <Test()>
+    Shared Sub ReplyAllWarnsAHiddenRecipientAndCancelStopsTheReply()
+        Dim addin As Connect = Nothing
+        Dim host = StartTests.StartHost(addin)
+        Try
+            ThisApp.Settings.DisplayAddressList = False
+            ThisApp.Settings.PromptForBCC = True
+            ThisApp.Settings.BccList.Append("anna.weber@example.com")
+            ThisApp.Settings.Write()
+            host.ActiveExplorer.SelectItems(Mail(host, "Newsletter December"))
+            Dim bccShown As Boolean
+            Ui.WhenShown(Of frmReplySimple)(Function(f)
+                                                bccShown = Not CType(f.Controls.Find("SplitContainer1", True)(0), SplitContainer).Panel1Collapsed
+                                                Return Ui.Click(f, "cmdCancel")
+                                            End Function)
+            Dim cancel As Boolean
+            addin.MsoButtonClick(New Ui.RibbonControl("ReplyAll"), cancel)
+            IsTrue(bccShown, "Bcc warning shown")
+            IsTrue(cancel, "Cancel stops the built-in reply")
+            IsTrue(Not Ui.WaitFor(Function() host.ActiveInspector IsNot Nothing, 500), "no reply made")
+        Finally
+            addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
+        End Try
+    End Sub
+
+    <Test()>
+    Shared Sub AddressListMatchesEntriesAndDomainPatterns()
+        Dim app As New Application()
+        Dim list As New AddressList(AddressListEnum.Blacklist)
+        list.Append(app.ValidateAddress(" tom.brown@partner.example.org "))
+        list.Append(app.ValidateAddress("@Example.COM"))
+        list.Append(app.ValidateAddress("%@news.example.net"))
+        AreEqual(1, list.Count, "plain entries")
+        AreEqual(2, list.CountSubstring, "patterns")
+        IsTrue(list.AddressExists("tom.brown@partner.example.org"), "whole entry")
+        IsTrue(Not list.AddressExists("jan.koch@partner.example.org"), "other address of the same domain")
+        IsTrue(list.AddressExists("Lisa.Meyer@EXAMPLE.com"), "domain pattern, any case")
+        IsTrue(Not list.AddressExists("lisa@sub.example.com"), "subdomain is another domain")
+        IsTrue(list.AddressExists("info@news.example.net"), "% stored as *")
+        IsTrue(Not list.AddressExists("  "), "empty")
+        AreEqual("", app.ValidateAddress(Nothing), "Nothing")
+    End Sub
+
+    Friend Shared Function RecipientList(ByVal item As Object) As String
+        Dim l As New List(Of String)
+        For Each r In item.Recipients
+            l.Add(r.Name & " <" & r.Address & ">")
+        Next
+        Return String.Join("; ", l)
+    End Function
+
+End Class
