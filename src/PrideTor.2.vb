@@ -743,7 +743,7 @@ Partial Class PrideTor
                     lastMsg = ex.Message
                     ' Each frame line shows declaring type, method, line and column from the stack
                     ' frame.
-                    Msg = Msg & String.Format(AtText, m.ReflectedType.FullName, m.Name, sf.GetFileLineNumber, sf.GetFileColumnNumber) & vbCrLf
+                    Msg = Msg & String.Format(AtText, m?.ReflectedType?.FullName, m?.Name, sf.GetFileLineNumber, sf.GetFileColumnNumber) & vbCrLf
                 Next
             Next
             Return Msg

@@ -4,7 +4,7 @@ Imports C1.Win.C1FlexGrid.Classic
 ''' <summary>The ReplyAll job: the dialog before a reply to all and the recipients it leaves.</summary>
 Friend Class ReplyTests
 
-    Private Shared Function Mail(ByVal host As Outlook.Application, ByVal subject As String) As Outlook.MailItem
+    Friend Shared Function Mail(ByVal host As Outlook.Application, ByVal subject As String) As Outlook.MailItem
         For Each item In host.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).Items
             If item.Subject = subject Then Return item
         Next

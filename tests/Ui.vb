@@ -18,14 +18,17 @@ Friend Class Ui
     ''' Runs the action on the form of type T that shows, from inside its modal loop, until the
     ''' action returns True (it returns False while the form is not ready).
     ''' </summary>
-    Friend Shared Sub WhenShown(Of T As Form)(ByVal action As Func(Of T, Boolean))
+    Friend Shared Function WhenShown(Of T As Form)(ByVal action As Func(Of T, Boolean)) As Timer
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, Sub()
                                    Dim f = System.Windows.Forms.Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
-                                   If f IsNot Nothing AndAlso action(f) Then timer.Stop()
+                                   If f Is Nothing Then Return
+                                   timer.Stop()
+                                   If Not action(f) Then timer.Start()
                                End Sub
         timer.Start()
-    End Sub
+        Return timer
+    End Function
 
     ''' <summary>Raises Activated as a window manager does when the form gets the focus (Xvfb has none).</summary>
     Friend Shared Function Activate(ByVal f As Form) As Boolean
@@ -43,8 +46,10 @@ Friend Class Ui
         Return condition()
     End Function
 
+    ''' <summary>Clicks the button found by its name or, failing that, by its text.</summary>
     Friend Shared Function Click(ByVal f As Form, ByVal name As String) As Boolean
-        CType(f.Controls.Find(name, True)(0), Button).PerformClick()
+        Dim found = f.Controls.Find(name, True)
+        CType(If(found.Length > 0, found(0), f.Controls.OfType(Of Button).First(Function(b) b.Text = name)), Button).PerformClick()
         Return True
     End Function
 
