@@ -17,6 +17,7 @@ Friend Class ReplyTests
         Dim host = StartTests.StartHost(addin)
         Try
             ThisApp.Settings.DisplayAddressList = True
+            ThisApp.Settings.BlackList.Clear()
             ThisApp.Settings.Write()
             host.ActiveExplorer.SelectItems(Mail(host, "Project meeting on Monday"))
             Dim shown As Boolean
