@@ -18,6 +18,7 @@ Friend Class ReplyTests
         Try
             ThisApp.Settings.DisplayAddressList = True
             ThisApp.Settings.BlackList.Clear()
+            ThisApp.Settings.SaveBlackList()
             ThisApp.Settings.Write()
             host.ActiveExplorer.SelectItems(Mail(host, "Project meeting on Monday"))
             Dim shown As Boolean
@@ -49,6 +50,7 @@ Friend Class ReplyTests
             ThisApp.Settings.DisplayAddressList = False
             ThisApp.Settings.PromptForBCC = True
             ThisApp.Settings.BccList.Append("anna.weber@example.com")
+            ThisApp.Settings.SaveBccList()
             ThisApp.Settings.Write()
             host.ActiveExplorer.SelectItems(Mail(host, "Newsletter December"))
             Dim bccShown As Boolean

@@ -32,7 +32,7 @@ Friend Class SettingsTests
             IsTrue(Not ReplyTests.RecipientList(host.ActiveInspector.CurrentItem).Contains("team@example.com"), "blacklisted address left out")
         Finally
             ThisApp.Settings.BlackList.Clear()
-            ThisApp.Settings.Write()
+            ThisApp.Settings.SaveBlackList()
             addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
         End Try
     End Sub
