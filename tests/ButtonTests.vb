@@ -53,4 +53,23 @@ Friend Class ButtonTests
         End Try
     End Sub
 
+    <Test()>
+    Shared Sub HelpWithoutTheDocumentationShowsTheError()
+        Dim addin As Connect = Nothing
+        StartTests.StartHost(addin)
+        Try
+            IsTrue(Not IO.File.Exists(PrideTor.Folder.GetFolderCommonAppData() & "ReplyAll Dokumentation.pdf"), "documentation not installed")
+            Dim shown As Boolean
+            Ui.WhenShown(Of Form)(Function(f)
+                                      shown = f.GetType().Name = "MessageBoxForm"
+                                      f.Close()
+                                      Return True
+                                  End Function)
+            addin.MyButtonClick(New Ui.RibbonControl("Help"))
+            IsTrue(shown, "error message shown")
+        Finally
+            addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
+        End Try
+    End Sub
+
 End Class
