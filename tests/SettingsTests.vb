@@ -81,4 +81,50 @@ Friend Class SettingsTests
         End Try
     End Sub
 
+    ''' <summary>Reads the given settings file into new settings; the file in place is restored.</summary>
+    Private Shared Function ReadFile(ByVal content As String, Optional ByVal writeBack As Boolean = False) As Settings
+        Dim file = PrideTor.Folder.GetFolderCommonAppData() & "settings.xml"
+        Dim saved = If(IO.File.Exists(file), IO.File.ReadAllText(file), Nothing)
+        Try
+            IO.File.WriteAllText(file, content)
+            Dim sett As New Settings()
+            sett.Read()
+            If writeBack Then
+                sett.Write()
+                sett = New Settings()
+                sett.Read()
+            End If
+            Return sett
+        Finally
+            If saved Is Nothing Then IO.File.Delete(file) Else IO.File.WriteAllText(file, saved)
+        End Try
+    End Function
+
+    <Test()>
+    Shared Sub SettingsVersion1AreReadAndWrittenBackAsVersion2()
+        Dim addin As Connect = Nothing
+        StartTests.StartHost(addin)
+        addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
+        Dim v1 = "<?xml version=""1.0""?><Settings version=""1""><DisplayAddressList>0</DisplayAddressList><PromptTitle>Reply</PromptTitle>" &
+                 "<PromptMessage>First line" & vbLf & "second line</PromptMessage><MaxRecipients>7</MaxRecipients></Settings>"
+        Dim sett = ReadFile(v1)
+        AreEqual("First line" & vbCrLf & "second line", sett.ReplyDlgSimple.PromptMessage, "line break of the simple dialog's message")
+        AreEqual(sett.ReplyDlgSimple.PromptMessage, sett.ReplyDlgAdrList.PromptMessage, "one message for both dialogs")
+        For Each sett In {sett, ReadFile(v1, True)}
+            IsTrue(Not sett.DisplayAddressList, "DisplayAddressList")
+            AreEqual(7, sett.MaxRecipients, "MaxRecipients")
+            AreEqual("Reply", sett.ReplyDlgAdrList.PromptTitle, "title")
+        Next
+    End Sub
+
+    <Test()>
+    Shared Sub SettingsOfAnUnknownVersionOrBrokenFileKeepTheDefaults()
+        Dim defaults As New Settings()
+        For Each content In {"<Settings version=""9""><MaxRecipients>7</MaxRecipients></Settings>", "<Settings version=""2""><MaxRecipients>7"}
+            Dim sett = ReadFile(content)
+            AreEqual(defaults.MaxRecipients, sett.MaxRecipients, "MaxRecipients from " & content)
+            AreEqual(defaults.DisplayAddressList, sett.DisplayAddressList, "DisplayAddressList from " & content)
+        Next
+    End Sub
+
 End Class
