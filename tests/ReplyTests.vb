@@ -86,6 +86,25 @@ Friend Class ReplyTests
         AreEqual("", app.ValidateAddress(Nothing), "Nothing")
     End Sub
 
+    <Test()>
+    Shared Sub RecipientsFallIntoInternalExternalAndNeverReply()
+        Dim addin As Connect = Nothing
+        Dim host = StartTests.StartHost(addin)
+        Try
+            ThisApp.Settings.BlackList.Clear()
+            ThisApp.Settings.BlackList.Append("jan.koch@partner.example.org")
+            ThisApp.Settings.SaveBlackList()
+            host.ActiveExplorer.SelectItems(Mail(host, "Project meeting on Monday"))
+            Dim handler As New ReplyHandler()
+            AreEqual(1, handler.Recipients.CountExternalRecipients, "external: the sender; the never-reply address left out")
+            AreEqual(3, handler.Recipients.CountInternalRecipients, "internal: the addresses of the user's own domain, the user included")
+        Finally
+            ThisApp.Settings.BlackList.Clear()
+            ThisApp.Settings.SaveBlackList()
+            addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
+        End Try
+    End Sub
+
     Friend Shared Function RecipientList(ByVal item As Object) As String
         Dim l As New List(Of String)
         For Each r In item.Recipients
