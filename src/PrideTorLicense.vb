@@ -12,6 +12,22 @@ Friend Class PrideTorLicense
             AddressListAndBCC = 1
         End Enum
 
+        ''' <summary>
+        ''' The product's licence terms: a 30-day trial (and update trial) with a reminder in its last
+        ''' 7 days, the passwords of the program's own trial records and the one licensed feature.
+        ''' </summary>
+        Friend Sub New()
+            _Features = New Collection
+            _MaxDays = 30
+            _UpdadeDays = 30
+            _ReminderDays = 7
+            _DefaultMajorVersion = My.Application.Info.Version.Major
+            _ProductID = "PrideTor." & ThisApp.DisplayName & ".Product"
+            _Mask = "PrideTor." & ThisApp.DisplayName & ".Trial"
+            _HiddenMsgSubject = "PrideTor." & ThisApp.DisplayName
+            [AddFeature](FeaturesEnum.AddressListAndBCC, _DefaultMajorVersion, False, License.LicenseStateEnum.lsBasic)
+        End Sub
+
         Friend Function GetFeatureName(ByVal Index As FeaturesEnum) As String
             Select Case Index
                 Case FeaturesEnum.AddressListAndBCC

@@ -104,7 +104,6 @@ Friend Class SettingsTests
     Shared Sub SettingsVersion1AreReadAndWrittenBackAsVersion2()
         Dim addin As Connect = Nothing
         StartTests.StartHost(addin)
-        addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
         Dim v1 = "<?xml version=""1.0""?><Settings version=""1""><DisplayAddressList>0</DisplayAddressList><PromptTitle>Reply</PromptTitle>" &
                  "<PromptMessage>First line" & vbLf & "second line</PromptMessage><MaxRecipients>7</MaxRecipients></Settings>"
         Dim sett = ReadFile(v1)
@@ -115,16 +114,20 @@ Friend Class SettingsTests
             AreEqual(7, sett.MaxRecipients, "MaxRecipients")
             AreEqual("Reply", sett.ReplyDlgAdrList.PromptTitle, "title")
         Next
+        addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
     End Sub
 
     <Test()>
     Shared Sub SettingsOfAnUnknownVersionOrBrokenFileKeepTheDefaults()
+        Dim addin As Connect = Nothing
+        StartTests.StartHost(addin)
         Dim defaults As New Settings()
         For Each content In {"<Settings version=""9""><MaxRecipients>7</MaxRecipients></Settings>", "<Settings version=""2""><MaxRecipients>7"}
             Dim sett = ReadFile(content)
             AreEqual(defaults.MaxRecipients, sett.MaxRecipients, "MaxRecipients from " & content)
             AreEqual(defaults.DisplayAddressList, sett.DisplayAddressList, "DisplayAddressList from " & content)
         Next
+        addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
     End Sub
 
 End Class
