@@ -23,9 +23,10 @@ Friend Class PrideTorLicense
             _ReminderDays = 7
             _DefaultMajorVersion = My.Application.Info.Version.Major
             _ProductID = "PrideTor." & ThisApp.DisplayName & ".Product"
-            _Mask = "PrideTor." & ThisApp.DisplayName & ".Trial"
+            ' The licence-file reader takes its key from the first 63 characters of the mask.
+            _Mask = "PrideTor." & ThisApp.DisplayName & ".LicenseMask.0123456789.abcdefghijklmnopqrstuvwxyz"
             _HiddenMsgSubject = "PrideTor." & ThisApp.DisplayName
-            [AddFeature](FeaturesEnum.AddressListAndBCC, _DefaultMajorVersion, False, License.LicenseStateEnum.lsBasic)
+            [AddFeature](FeaturesEnum.AddressListAndBCC, _DefaultMajorVersion, True, License.LicenseStateEnum.lsBasic)
         End Sub
 
         Friend Function GetFeatureName(ByVal Index As FeaturesEnum) As String

@@ -10,6 +10,7 @@ Friend Class LicenseTests
             IsTrue(PrideTorLicense.License.IsDemo, "trial")
             IsTrue(Not PrideTorLicense.License.IsDemoExpiredOrLocked(True), "not expired")
             AreEqual(30 - CInt((Today - CDate(started).Date).TotalDays), PrideTorLicense.License.DaysRemaining, "days left")
+            IsTrue(PrideTor.Registry.CurrentUser.AppSettings.GetValueString("VersionInfo").StartsWith("#pridetor"), "trial start stored")
         Finally
             addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
         End Try
