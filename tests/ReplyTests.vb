@@ -69,6 +69,39 @@ Friend Class ReplyTests
     End Sub
 
     <Test()>
+    Shared Sub TwoRepliesInARowInTheHostEachTakeTheSelectedMail()
+        Dim addin As Connect = Nothing
+        Dim host = StartTests.StartHost(addin)
+        Dim window As New Global.Host.MainWindow(host.ActiveExplorer, addin)
+        Dim dialog As Timer = Nothing
+        Try
+            ThisApp.Settings.DisplayAddressList = True
+            ThisApp.Settings.PromptForBCC = True
+            ThisApp.Settings.BccList.Append("anna.weber@example.com")
+            ThisApp.Settings.Write()
+            window.Show()
+            For Each subject In {"Project meeting on Monday", "Newsletter December"}
+                window.Mails.Items.Cast(Of ListViewItem).First(Function(i) i.Text = subject).Selected = True
+                dialog = Ui.WhenShown(Of frmReplyAdrList)(Function(f)
+                                                               If CType(f.Controls.Find("fg", True)(0), C1FlexGridClassic).Rows <= 1 Then Return Ui.Activate(f)
+                                                               Return Ui.Click(f, "cmdReplySelection")
+                                                           End Function)
+                window.Ribbon.Items("ReplyAll").PerformClick()
+                IsTrue(Ui.WaitFor(Function() System.Windows.Forms.Application.OpenForms.OfType(Of Global.Host.InspectorWindow).Any(Function(w) w.Text = "RE: " & subject)), "reply window for " & subject)
+            Next
+            Dim reply = System.Windows.Forms.Application.OpenForms.OfType(Of Global.Host.InspectorWindow).First(Function(w) w.Text = "RE: Newsletter December")
+            IsTrue(reply.Content.Text.Contains("To: News; Customers"), reply.Content.Text)
+        Finally
+            dialog?.Stop()
+            For Each w In System.Windows.Forms.Application.OpenForms.OfType(Of Global.Host.InspectorWindow).ToArray()
+                w.Close()
+            Next
+            window.Close()
+            addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
+        End Try
+    End Sub
+
+    <Test()>
     Shared Sub AddressListMatchesEntriesAndDomainPatterns()
         Dim app As New Application()
         Dim list As New AddressList(AddressListEnum.Blacklist)

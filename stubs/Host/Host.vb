@@ -4,51 +4,77 @@
 
 Friend Module Program
 
-    Private _addin As Object
-    Private _explorer As Outlook.Explorer
+    <STAThread()>
+    Sub Main(ByVal args() As String)
+        Dim mailbox As New Outlook.Application(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample-mailbox.txt"))
+        Dim explorer = mailbox.Explorers.Add()
+        explorer.Display()
+        ' CreateObject finds the ProgId only in loaded assemblies.
+        Reflection.Assembly.Load("ReplyAll")
+        Dim addin = CreateObject("ReplyAll.Connect")
+        addin.OnConnection(mailbox, Extensibility.ext_ConnectMode.ext_cm_Startup, Nothing, Nothing)
+        addin.OnStartupComplete(Nothing)
+
+        Dim form As New MainWindow(explorer, addin)
+        If args.Contains("--smoke") Then
+            Console.WriteLine("buttons: " & String.Join(" ", form.Ribbon.Items.Cast(Of ToolStripItem).Select(Function(b) b.Name)))
+            addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
+            Return
+        End If
+        AddHandler form.FormClosed, Sub() addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
+        Application.Run(form)
+    End Sub
+
+End Module
+
+''' <summary>
+''' The explorer's window: the mails of its folder and the add-in's ribbon. Activating the window or
+''' selecting a mail activates the explorer; each inspector that is displayed gets an InspectorWindow.
+''' </summary>
+Public Class MainWindow
+    Inherits Form
+
+    Private ReadOnly _explorer As Outlook.Explorer
+    Private ReadOnly _addin As Object
+    Public ReadOnly Mails As New ListView With {.Dock = DockStyle.Fill, .View = View.Details, .FullRowSelect = True, .HideSelection = False, .MultiSelect = False}
+    Public ReadOnly Ribbon As New ToolStrip
 
     ''' <summary>The ribbon control handed to the add-in's callbacks; Context is the explorer.</summary>
     Private Class RibbonControl
         Implements Microsoft.Office.Core.IRibbonControl
-        Public Sub New(ByVal Id As String)
+        Public Sub New(ByVal Id As String, ByVal Context As Object)
             Me.Id = Id
+            Me.Context = Context
         End Sub
         Public ReadOnly Property Id As String Implements Microsoft.Office.Core.IRibbonControl.Id
         Public ReadOnly Property Tag As String = "" Implements Microsoft.Office.Core.IRibbonControl.Tag
         Public ReadOnly Property Context As Object Implements Microsoft.Office.Core.IRibbonControl.Context
-            Get
-                Return _explorer
-            End Get
-        End Property
     End Class
 
-    <STAThread()>
-    Sub Main(ByVal args() As String)
-        Dim mailbox As New Outlook.Application(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample-mailbox.txt"))
-        _explorer = mailbox.Explorers.Add()
-        _explorer.Display()
-        ' CreateObject finds the ProgId only in loaded assemblies.
-        Reflection.Assembly.Load("ReplyAll")
-        _addin = CreateObject("ReplyAll.Connect")
-        _addin.OnConnection(mailbox, Extensibility.ext_ConnectMode.ext_cm_Startup, Nothing, Nothing)
-        _addin.OnStartupComplete(Nothing)
-
-        Dim form As New Form With {.Text = "ReplyAll host - " & _explorer.Caption, .Width = 800, .Height = 400}
-        Dim list As New ListView With {.Dock = DockStyle.Fill, .View = View.Details, .FullRowSelect = True, .HideSelection = False}
+    Public Sub New(ByVal Explorer As Outlook.Explorer, ByVal Addin As Object)
+        _explorer = Explorer
+        _addin = Addin
+        Text = "ReplyAll host - " & Explorer.Caption
+        Width = 800
+        Height = 400
         For Each col In {"Subject", "From", "To", "Cc"}
-            list.Columns.Add(col, 190)
+            Mails.Columns.Add(col, 190)
         Next
-        For Each mail As Outlook.ItemProperties In _explorer.CurrentFolder.Items
-            list.Items.Add(New ListViewItem({mail.Subject, mail.SenderName, mail.To, mail.CC}) With {.Tag = mail})
+        For Each mail As Outlook.ItemProperties In Explorer.CurrentFolder.Items
+            Mails.Items.Add(New ListViewItem({mail.Subject, mail.SenderName, mail.To, mail.CC}) With {.Tag = mail})
         Next
-        AddHandler list.SelectedIndexChanged, Sub() _explorer.SelectItems(list.SelectedItems.Cast(Of ListViewItem).Select(Function(i) i.Tag).ToArray())
+        AddHandler Mails.SelectedIndexChanged, Sub()
+                                                   ActivateExplorer()
+                                                   _explorer.SelectItems(Mails.SelectedItems.Cast(Of ListViewItem).Select(Function(i) i.Tag).ToArray())
+                                               End Sub
+        AddHandler Activated, Sub() ActivateExplorer()
+        AddHandler Explorer.Application.Inspectors.NewInspector, AddressOf InspectorOpened
 
         ' One button per ribbon <button>, plus "Reply All" for the repurposed built-in command.
-        Dim bar As New ToolStrip
         Dim ui As New Xml.XmlDocument
         ui.LoadXml(_addin.GetCustomUI("Microsoft.Outlook.Explorer"))
         For Each el As Xml.XmlElement In ui.SelectNodes("//*[local-name()='command' and @idMso='ReplyAll'] | //*[local-name()='button']")
-            Dim ctl As New RibbonControl(If(el.HasAttribute("idMso"), el.GetAttribute("idMso"), el.GetAttribute("id")))
+            Dim ctl As New RibbonControl(If(el.HasAttribute("idMso"), el.GetAttribute("idMso"), el.GetAttribute("id")), Explorer)
             Dim btn As New ToolStripButton(If(el.LocalName = "command", "Reply All", el.GetAttribute("label"))) With {.Name = ctl.Id}
             If el.HasAttribute("getImage") Then
                 Try
@@ -59,18 +85,27 @@ Friend Module Program
             End If
             Dim onAction = el.GetAttribute("onAction")
             AddHandler btn.Click, Sub() ButtonClick(onAction, ctl)
-            bar.Items.Add(btn)
+            Ribbon.Items.Add(btn)
         Next
-        form.Controls.Add(list)
-        form.Controls.Add(bar)
+        Controls.Add(Mails)
+        Controls.Add(Ribbon)
+    End Sub
 
-        If args.Contains("--smoke") Then
-            Console.WriteLine("buttons: " & String.Join(" ", bar.Items.Cast(Of ToolStripItem).Select(Function(b) b.Name)))
-            _addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
-            Return
-        End If
-        AddHandler form.FormClosed, Sub() _addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
-        Application.Run(form)
+    Private Sub ActivateExplorer()
+        If _explorer.IsOpen Then _explorer.Display()
+    End Sub
+
+    ''' <summary>
+    ''' The inspector's window is built once it is first displayed, after the add-in's handler has
+    ''' returned, as the add-in edits the item only after Display.
+    ''' </summary>
+    Private Sub InspectorOpened(ByVal Inspector As Outlook.Inspector)
+        Dim shown = False
+        AddHandler Inspector.Activate, Sub()
+                                           If shown OrElse Not IsHandleCreated Then Return
+                                           shown = True
+                                           BeginInvoke(New MethodInvoker(Sub() If Inspector.IsOpen Then Call New InspectorWindow(Inspector).Show()))
+                                       End Sub
     End Sub
 
     ''' <summary>
@@ -99,9 +134,30 @@ Friend Module Program
         ' edits the response before it is shown.
         _explorer.SelectItems(selected)
         Dim response = selected(0).ReplyAll()
-        If response Is Nothing Then Return
-        response.Display()
-        MsgBox("To: " & response.To & vbCrLf & "Cc: " & response.CC, MsgBoxStyle.Information, response.Subject)
+        If response IsNot Nothing Then response.Display()
     End Sub
 
-End Module
+End Class
+
+''' <summary>
+''' An inspector's window: the item's subject, recipients and body. Activating it activates the
+''' inspector; closing it closes the inspector.
+''' </summary>
+Public Class InspectorWindow
+    Inherits Form
+
+    Public ReadOnly Content As New TextBox With {.Dock = DockStyle.Fill, .Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Vertical}
+
+    Public Sub New(ByVal Inspector As Outlook.Inspector)
+        Dim item = Inspector.CurrentItem
+        Text = Inspector.Caption
+        Width = 500
+        Height = 350
+        Content.Text = "Subject: " & item.Subject & vbCrLf & "To: " & item.To & vbCrLf & "Cc: " & item.CC & vbCrLf & vbCrLf & item.Body
+        Controls.Add(Content)
+        AddHandler Shown, Sub() Content.Select(0, 0)
+        AddHandler Activated, Sub() If Inspector.IsOpen Then Inspector.Display()
+        AddHandler FormClosed, Sub() Inspector.CloseWindow()
+    End Sub
+
+End Class
