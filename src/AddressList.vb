@@ -164,17 +164,15 @@ Friend Class AddressList
     End Property
 
     ''' <summary>
-    ''' The same index is applied to both collections, so one call can remove both a plain entry
-    ''' and a pattern.
+    ''' The index runs over the plain entries first and goes on into the patterns, so one call
+    ''' removes one entry.
     ''' </summary>
     Friend Sub Remove(ByVal index As Integer)
         If _List.Count >= index Then
             _List.Remove(index)
             Changed = True
-        End If
-
-        If _ListSubstring.Count >= index Then
-            _ListSubstring.Remove(index)
+        ElseIf _ListSubstring.Count >= index - _List.Count Then
+            _ListSubstring.Remove(index - _List.Count)
             Changed = True
         End If
     End Sub

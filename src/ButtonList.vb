@@ -28,7 +28,7 @@ Friend Class ButtonList
         ''' "&amp;Reply" shows as "Reply".
         ''' </summary>
         Public Overrides Function ToString() As String
-            Return Me.Caption.Replace("&", "")
+            Return (Me.Caption & "").Replace("&", "")
         End Function
 
         Friend ReadOnly Property ControlDescription() As String

@@ -223,7 +223,8 @@ Friend Class ClickHandler
 			PrideTor.Log.WriteMsg(ex)
 			MsgBox(ex.Message, MsgBoxStyle.Information)
 		Finally
-			_calledByCmdBar = False
+			' A reply handed to the timer still needs the flag; Timer_Elapsed clears it then.
+			If _RhForTimer Is Nothing Then _calledByCmdBar = False
 		End Try
 	End Sub
 
@@ -263,9 +264,11 @@ Friend Class ClickHandler
 		Catch
 			' Stopping the timer on failure keeps a reply from being replayed.
 			_Timer.Stopp()
+			_RhForTimer = Nothing
 			Throw
 		Finally
-			If Handler IsNot Nothing Then
+			' The handler handed to the timer is disposed by Timer_Elapsed.
+			If Handler IsNot Nothing AndAlso Handler IsNot _RhForTimer Then
 				Handler.Dispose()
 				Handler = Nothing
 			End If
@@ -324,6 +327,7 @@ Friend Class ClickHandler
 				_RhForTimer = Nothing
 			End If
 			GC.Collect()
+			_calledByCmdBar = False
 			' Cleared last, so clicks stay ignored until all cleanup is done.
 			_IgnoreClick = False
 		End Try

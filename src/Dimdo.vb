@@ -617,10 +617,9 @@ Partial Class PrideTor
                     Index = value.IndexOf(":")
                     If Index > -1 Then
                         _Type = value.Substring(0, Index)
-                        ' Only a prefix that, lower-cased, equals smtp wrapped in double-quote
-                        ' characters marks the default SMTP address; its quotes are then removed
-                        ' from the stored type.
-                        If _Type.ToLower = """smtp""" Then
+                        ' Only the upper-case prefix SMTP marks the default SMTP address; other
+                        ' addresses of the user carry it in lower case.
+                        If _Type = "SMTP" Then
                             _IsDefaultSmtpAddress = True
                             _Type = _Type.Replace("""", "")
                         End If

@@ -118,7 +118,7 @@ Partial Class PrideTor
                 If ReturnUncPath Then
                     tmp = New File(s)
                     s = UNCPath.GetUncPath(tmp.Directory.FullName)
-                    s &= tmp.Name
+                    s = IO.Path.Combine(s, tmp.Name)
                 End If
                 tmp = New File(s)
                 OpenFile = tmp
@@ -202,10 +202,10 @@ Partial Class PrideTor
                         ' Keeps the form inside the working area of the screen holding it. With a
                         ' working width of 1920, a saved Left of 1800 and a Width of 400, Left
                         ' becomes 1520. Top is handled the same way with Height.
-                        If Left < 0 Then Left = 0
-                        If Left + Width > WorkArea.Width Then Left = WorkArea.Width - Width
-                        If Top < 0 Then Top = 0
-                        If Top + Height > WorkArea.Height Then Top = WorkArea.Height - Height
+                        If Left < WorkArea.Left Then Left = WorkArea.Left
+                        If Left + Width > WorkArea.Right Then Left = WorkArea.Right - Width
+                        If Top < WorkArea.Top Then Top = WorkArea.Top
+                        If Top + Height > WorkArea.Bottom Then Top = WorkArea.Bottom - Height
                         _LastLeft = Left
                         _LastTop = Top
                         _LastWidth = Width

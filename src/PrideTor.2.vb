@@ -606,9 +606,9 @@ Partial Class PrideTor
                 End If
                 If Append Then
                     ' LimitFileSize can switch Append to False and replace Msg with trimmed old
-                    ' content plus the new message, so the branch below then rewrites the file.
+                    ' content plus the new message, so the stream then rewrites the file.
                     LimitFileSize(Msg, File, Append)
-                    fs = New FileStream(File, FileMode.Append, FileAccess.Write)
+                    fs = New FileStream(File, If(Append, FileMode.Append, FileMode.Create), FileAccess.Write)
                 Else
                     ' OpenOrCreate plus SetLength(0) empties an existing file, so the write
                     ' replaces its content.
@@ -751,10 +751,10 @@ Partial Class PrideTor
 
         ''' <summary>Limit log file size by using a ring buffer</summary>
         Private Shared Sub LimitFileSize(ByRef Msg As String, ByVal File As String, ByRef Append As Boolean)
-            ' FileSize is -1 for a missing file and 0 for an empty one; in both cases nothing is
-            ' trimmed and the message is simply appended.
-            Dim NewMsgLen As Integer = Msg.Length
-            Dim OldMsgLen As Integer = FileSize
+            ' Sizes are in bytes of UTF-16 text. The old size is -1 for a missing file and 0 for an
+            ' empty one; in both cases nothing is trimmed and the message is simply appended.
+            Dim NewMsgLen As Integer = 2 * Msg.Length
+            Dim OldMsgLen As Integer = If(IO.File.Exists(File), CInt(New FileInfo(File).Length), -1)
             Dim OldMsg As String = ""
 
             If OldMsgLen > 0 Then
@@ -774,7 +774,7 @@ Partial Class PrideTor
                             ' uses.
                             sr = New StreamReader(fs, System.Text.Encoding.Unicode)
                             OldMsg = sr.ReadToEnd & Msg
-                            OldMsg = OldMsg.Substring((2 * OldMsg.Length) - _MaxFileSize)
+                            OldMsg = OldMsg.Substring(OldMsg.Length - _MaxFileSize \ 2)
                             Msg = OldMsg
                             ' Append False makes WriteFile truncate the file and write the trimmed
                             ' text in place of the old content.
@@ -894,8 +894,8 @@ Partial Class PrideTor
         Friend Shared Function Start(ByVal path As String) As Boolean
             Try
                 ' The path is opened only if it exists; Process.Start on a folder opens it in
-                ' Explorer, and errors are logged.
-                If Directory.Exists(path) Then System.Diagnostics.Process.Start(path)
+                ' Explorer, and errors are logged. True tells that it was opened.
+                If Directory.Exists(path) Then System.Diagnostics.Process.Start(path) : Return True
             Catch ex As Exception
                 Log.WriteMsg(ex)
             End Try

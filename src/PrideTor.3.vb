@@ -226,8 +226,8 @@ Friend Partial Class PrideTor
 
         End Function
         ''' <summary>
-        ''' Returns early for a dead handle. Otherwise it sends E_GETSEL with both parameters 0 and
-        ''' keeps the combined result in iRst.
+        ''' Returns early for a dead handle. Otherwise it sends E_GETSEL with both parameters 0; the
+        ''' start is the low word of the result and the end its high word.
         ''' </summary>
         Friend Shared Sub GetSelectedPosition(ByVal lHwnd As Integer, ByRef lStartPos As Integer, ByRef lEndPos As Integer)
 
@@ -239,6 +239,8 @@ Friend Partial Class PrideTor
             End If
 
             iRst = SendMessageByLongA(lHwnd, E_GETSEL, 0, 0)
+            lStartPos = iRst And &HFFFF
+            lEndPos = (iRst >> 16) And &HFFFF
 
         End Sub
         ''' <summary>

@@ -151,18 +151,18 @@ Partial Friend Class PrideTor
          End If
       End Function
       ''' <summary>
-      ''' Tries three default-constructed encodings in a fixed order and returns the first whose
-      ''' GetPreamble bytes begin the data. An encoding with an empty preamble can never match
+      ''' Tries three default-constructed encodings in a fixed order, UTF-32 before UTF-16 whose
+      ''' preamble begins the UTF-32 one, and returns the first whose GetPreamble bytes begin the data. An encoding with an empty preamble can never match
       ''' because of the length check below. Empty data returns Nothing.
       ''' </summary>
       Friend Shared Function DetectEncodingFromBom(data As Byte()) As System.Text.Encoding
          Dim encoding As System.Text.Encoding = Nothing
          If data.Length = 0 Then Return Nothing
+         encoding = New System.Text.UTF32Encoding
+         If DataStartsWithBom(data, encoding) Then Return encoding
          encoding = New System.Text.UnicodeEncoding
          If DataStartsWithBom(data, encoding) Then Return encoding
          encoding = New System.Text.UTF8Encoding
-         If DataStartsWithBom(data, encoding) Then Return encoding
-         encoding = New System.Text.UTF32Encoding
          If DataStartsWithBom(data, encoding) Then Return encoding
          Return Nothing
       End Function
@@ -766,11 +766,8 @@ Partial Friend Class PrideTor
                ' CRLF pairs shrink to LF before quoting, so a multi-line field keeps single line
                ' feeds inside the quotes.
                If csv.IndexOf(vbCrLf) > -1 Then csv = csv.Replace(vbCrLf, vbLf)
-               csv = q & csv & q
-               ' After wrapping, a value that began or ended with a double quote has two at that
-               ' end, which become three, e.g. x" turns into "x""".
-               If csv.StartsWith(qq) Then csv = qqq & csv.Substring(2)
-               If csv.EndsWith(qq) Then csv = csv.Substring(0, csv.Length - 2) & qqq
+               ' Every double quote of the value is doubled, e.g. x" turns into "x""".
+               csv = q & csv.Replace(q, qq) & q
             End If
          End If
          Return csv
@@ -963,8 +960,8 @@ Partial Friend Class PrideTor
       Friend ReadOnly Property NameOnly As String
          Get
             ' Cuts the name at the last occurrence of the extension, so archive.tar.gz gives
-            ' archive.tar.
-            Dim index As Integer = _Info.Name.LastIndexOf(_Info.Extension)
+            ' archive.tar; a name without an extension stays whole.
+            Dim index As Integer = If(_Info.Extension.Length = 0, _Info.Name.Length, _Info.Name.LastIndexOf(_Info.Extension))
             Return _Info.Name.Substring(0, index)
          End Get
       End Property
@@ -984,7 +981,7 @@ Partial Friend Class PrideTor
                                   IO.FileAccess.Read,
                                   IO.FileShare.Read)
                Else
-                  fs = _Info.OpenRead
+                  fs = _Info.Open(IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None)
                End If
                ' StreamReader honours a byte order mark, so UTF-16 text from Write reads back
                ' correctly; an empty file skips the reader.
@@ -1089,6 +1086,7 @@ Partial Friend Class PrideTor
          ' the previous call.
          _Sw = New IO.StreamWriter(_Fs, System.Text.Encoding.Unicode)
          _Sw.Write(msg)
+         _Sw.Flush()
       End Sub
    End Class
 #End Region

@@ -85,14 +85,14 @@ Friend Class PrideTorFlexGrid
 	
 	''' <summary>
 	''' Maps each ImageList key to its image, so a cell whose value equals a key shows that
-	''' image. Hashtable.Add throws on a repeated key, and nothing here catches it.
+	''' image. Images without a key are left out.
 	''' </summary>
 	Friend Shared Function CreateColImageMap(ByVal fg As C1FlexGridClassic, ByVal col As Integer, ByVal iml As System.Windows.Forms.ImageList, Optional ByVal align As ImageAlignEnum = C1.Win.C1FlexGrid.ImageAlignEnum.CenterCenter, Optional ByVal showText As Boolean = False) As C1.Win.C1FlexGrid.Column
 		With iml.Images
 			Dim oHashTable As New System.Collections.Hashtable(.Count)
 			Dim i As Integer
 			For i = 0 To .Count - 1
-				oHashTable.Add(.Keys(i), .Item(i))
+				If .Keys(i).Length > 0 Then oHashTable.Add(.Keys(i), .Item(i))
 			Next
 			
 			Dim c As C1.Win.C1FlexGrid.Column = fg.ColumnCollection(col)
@@ -111,7 +111,7 @@ Friend Class PrideTorFlexGrid
 			Dim oHashTable As New System.Collections.Hashtable(.Count)
 			Dim i As Integer
 			For i = 0 To .Count - 1
-				oHashTable.Add(.Keys(i), .Item(i))
+				If .Keys(i).Length > 0 Then oHashTable.Add(.Keys(i), .Item(i))
 			Next
 			
 			For i = 0 To cols.Length - 1

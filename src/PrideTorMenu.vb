@@ -127,7 +127,7 @@ Friend Class PrideTorMenu
 		
 		Friend ReadOnly Property IsInspector() As Boolean
 			Get
-				Return (TypeOf _ParentPtr Is Microsoft.Office.Interop.Outlook.Inspector)
+				Return (TypeOf _ParentPtr?.MsWindow Is Microsoft.Office.Interop.Outlook.Inspector)
 			End Get
 		End Property
 		

@@ -149,6 +149,10 @@ Friend Class PrideTorOutlook
             If ThisApp.UseInspector Then
                 PrideTorOutlook.Inspectors.Init(MsOutlook.Inspectors)
             End If
+            ' The window found active moves behind the windows enumerated after it.
+            For Index As Integer = 1 To PrideTorOutlook.ActiveWindow.ListCount
+                If PrideTorOutlook.ActiveWindow.ListItemVb(Index).MsWindow Is MsOutlook.ActiveWindow Then PrideTorOutlook.ActiveWindow.Add(PrideTorOutlook.ActiveWindow.ListItemVb(Index)) : Exit For
+            Next
 
             Try
                 ThisApp.Application.InitAfterOutlookWindows()

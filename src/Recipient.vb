@@ -13,7 +13,7 @@ Friend Class Recipient
     Implements IDisposable
 
     Friend Name As String
-    Friend Address As String
+    Friend Address As String = ""
     Friend DisplayAddress As String
     Friend IsExchange As Boolean
     Friend RemoveThisAddress As Boolean
@@ -140,9 +140,9 @@ Friend Class Recipient
     End Sub
 
     Private Sub GetAeProps(ByVal ae As Object)
-        ' Only an address entry of type "ex" counts as internal here. CheckMyDomainList can
-        ' still add more.
-        If CStr(ae.Type) = "ex" Then
+        ' Only an address entry of type "ex", in any case, counts as internal here.
+        ' CheckMyDomainList can still add more.
+        If String.Equals(CStr(ae.Type), "ex", StringComparison.OrdinalIgnoreCase) Then
             IsExchange = True
         Else
             IsExchange = False

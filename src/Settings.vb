@@ -367,7 +367,7 @@ Friend Class Settings
     End Set
   End Property
   Friend Function IsReadOnly() As Boolean
-    Return Me.IsReadOnly(PrideTor.Folder.GetFolderUserAppData() & INI_NAME)
+    Return Me.IsReadOnly(PrideTor.Folder.GetFolderCommonAppData() & INI_NAME)
   End Function
   ''' <summary>
   ''' An empty name counts as writable.

@@ -199,7 +199,7 @@ Partial Friend Class frmDlgConfig
     Private Sub cboControl_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboControl.SelectedIndexChanged
         Dim button As ButtonList.Button
         Dim buttonOffset As Integer
-        Dim toolTip As ToolTip
+        Static toolTip As New ToolTip
 
         ' This is skipped while the combo is rebuilt after an order or caption change, so the
         ' fields are not reloaded midway.
@@ -207,7 +207,6 @@ Partial Friend Class frmDlgConfig
 
         Try
             button = GetSelectedButton()
-            toolTip = New ToolTip
             toolTip.SetToolTip(cboControl, button.ControlDescription)
 
             chkDisplay.Checked = button.Display
@@ -224,9 +223,9 @@ Partial Friend Class frmDlgConfig
 
             ' The combo position equals the button's order, so the order entry is found relative
             ' to the first value in cboOrder. The second address-list group starts at 4, which
-            ' takes away 3.
+            ' takes away 3 in address-list mode.
             buttonOffset = cboControl.SelectedIndex
-            If buttonOffset > 2 Then
+            If _isAdrList AndAlso buttonOffset > 2 Then
                 buttonOffset = buttonOffset - 3
             End If
             cboOrder.SelectedIndex = buttonOffset

@@ -51,6 +51,7 @@ Friend Class frmDummy
             ' ShowDialog returns once the timer started in Load closes the form, about 200 ms
             ' later.
             frm.ShowDialog()
+            frm.Dispose()
         Catch ex As Exception
             PrideTor.Log.WriteMsg(ex)
         End Try

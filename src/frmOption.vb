@@ -388,9 +388,9 @@ Friend Class frmOption
 
             cmdBCCAddressList.Enabled = Not sett.DisableBCCAddressOption
 
-            ' The BCC frame is disabled only when both the warning box and the list button are
+            ' The BCC frame is disabled only when both check boxes and the list button are
             ' disabled.
-            If chkBCC.Enabled = False AndAlso cmdBCCAddressList.Enabled = False Then
+            If chkBCCSend.Enabled = False AndAlso cmdBCCAddressList.Enabled = False Then
                 fraBCC.Enabled = False
             Else
                 fraBCC.Enabled = True

@@ -110,7 +110,9 @@ Friend Class frmReplyAdrList
         tip = New ToolTip()
 
         ' _ignoreEvent keeps SelChange from calling EnableControls while the grid is reset. The
-        ' grid keeps one header row and one column per col_ constant.
+        ' grid keeps one header row and one column per col_ constant, and the next activation
+        ' fills it again.
+        _isActivated = False
         _ignoreEvent = True
         fg.Cols = 6
         fg.FixedCols = 0
@@ -135,6 +137,8 @@ Friend Class frmReplyAdrList
             fg.Anchor = AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right Or AnchorStyles.Top
             SplitContainer1.Panel1Collapsed = True
             fg.Anchor = sideBySide
+        Else
+            SplitContainer1.Panel1Collapsed = False
         End If
 
         tip = New ToolTip
@@ -395,8 +399,9 @@ Friend Class frmReplyAdrList
 
         For row = fg.FixedRows To fg.Rows - 1
             ' Collecting a row also sets RemoveThisAddress on its recipient. InitGrid shows such
-            ' recipients unchecked the next time the grid is built.
-            If fg.Cell(CellPropertySettings.flexcpChecked, row, col_Send) = CellCheckedSettings.flexUnchecked Then
+            ' recipients unchecked the next time the grid is built. Group header rows hold no
+            ' recipient.
+            If Not fg.IsSubtotal(row) AndAlso fg.Cell(CellPropertySettings.flexcpChecked, row, col_Send) = CellCheckedSettings.flexUnchecked Then
                 rcpt = fg.RowData(row)
                 rcpt.RemoveThisAddress = True
                 list.Add(rcpt)
@@ -826,7 +831,7 @@ Friend Class frmReplyAdrList
     End Sub
 
     Private Sub frmReply_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        ' The grid is built on the first activation of this instance only.
+        ' The grid is built on the first activation after InitControls only.
         If _isActivated Then Exit Sub
         _isActivated = True
         Try

@@ -322,7 +322,10 @@ Namespace C1.Win.C1FlexGrid.Classic
         Public Property Cell(setting As CellPropertySettings, r As Integer, c As Integer) As Object
             Get
                 Select Case setting
-                    Case CellPropertySettings.flexcpChecked : Return _rows(r).Checked(c)
+                    Case CellPropertySettings.flexcpChecked
+                        ' A cell of a Boolean column below the fixed rows reads as unchecked until it is set.
+                        If _rows(r).Checked(c) = CellCheckedSettings.flexNoCheckbox AndAlso r >= FixedRows AndAlso _cols(c).DataType Is GetType(Boolean) Then Return CellCheckedSettings.flexUnchecked
+                        Return _rows(r).Checked(c)
                     Case CellPropertySettings.flexcpBackColor : Return _rows(r).Back(c)
                     Case CellPropertySettings.flexcpAlignment : Return _cols(c).Alignment
                     Case Else : Return TextMatrix(r, c)

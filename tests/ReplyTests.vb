@@ -15,29 +15,41 @@ Friend Class ReplyTests
     Shared Sub ReplyAllKeepsOnlyTheCheckedRecipients()
         Dim addin As Connect = Nothing
         Dim host = StartTests.StartHost(addin)
+        Dim errorBox As Timer = Nothing
         Try
             ThisApp.Settings.DisplayAddressList = True
+            ThisApp.Settings.GroupAddresses = True
             ThisApp.Settings.BlackList.Clear()
             ThisApp.Settings.SaveBlackList()
             ThisApp.Settings.Write()
             host.ActiveExplorer.SelectItems(Mail(host, "Project meeting on Monday"))
-            Dim shown As Boolean
+            Dim shown, failed As Boolean
+            errorBox = Ui.WhenShown(Of Form)(Function(m)
+                                                 If m.GetType().Name <> "MessageBoxForm" Then Return False
+                                                 failed = True
+                                                 m.Close()
+                                                 Return True
+                                             End Function)
             Ui.WhenShown(Of frmReplyAdrList)(Function(f)
                                                  Dim fg = CType(f.Controls.Find("fg", True)(0), C1FlexGridClassic)
                                                  If fg.Rows <= fg.FixedRows Then Return Ui.Activate(f)
                                                  Dim r = fg.FindRow("Jan Koch", 0, 3, False)
                                                  fg.Cell(CellPropertySettings.flexcpChecked, r, 2) = CellCheckedSettings.flexUnchecked
                                                  shown = Ui.Click(f, "cmdReplySelection")
+                                                 If failed Then f.Close()
                                                  Return True
                                              End Function)
             Dim cancel As Boolean
             addin.MsoButtonClick(New Ui.RibbonControl("ReplyAll"), cancel)
-            IsTrue(shown, "address-list dialog shown")
+            IsTrue(shown AndAlso Not failed, "address-list dialog confirmed")
             IsTrue(cancel, "the add-in makes the reply itself")
             IsTrue(Ui.WaitFor(Function() host.ActiveInspector IsNot Nothing), "reply shown")
             Dim reply = host.ActiveInspector.CurrentItem
             AreEqual("Tom Brown <tom.brown@partner.example.org>; Lisa Meyer <lisa.meyer@example.com>; Team <team@example.com>", RecipientList(reply), "recipients left")
         Finally
+            errorBox?.Dispose()
+            ThisApp.Settings.GroupAddresses = False
+            ThisApp.Settings.Write()
             addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
         End Try
     End Sub
@@ -102,6 +114,39 @@ Friend Class ReplyTests
     End Sub
 
     <Test()>
+    Shared Sub AddressListDialogShownAgainShowsTheRecipientsAndTheBccWarning()
+        Dim addin As Connect = Nothing
+        Dim host = StartTests.StartHost(addin)
+        Try
+            ThisApp.Settings.DisplayAddressList = True
+            ThisApp.Settings.PromptForBCC = True
+            ThisApp.Settings.BccList.Append("anna.weber@example.com")
+            ThisApp.Settings.SaveBccList()
+            ThisApp.Settings.Write()
+            Dim dlg As New frmReplyAdrList
+            For Each subject In {"Project meeting on Monday", "Newsletter December"}
+                host.ActiveExplorer.SelectItems(Mail(host, subject))
+                Dim rows, tries As Integer
+                Dim bcc As Boolean
+                Ui.WhenShown(Of frmReplyAdrList)(Function(f)
+                                                     Dim fg = CType(f.Controls.Find("fg", True)(0), C1FlexGridClassic)
+                                                     tries += 1
+                                                     If fg.Rows <= fg.FixedRows AndAlso tries < 20 Then Return Ui.Activate(f)
+                                                     rows = fg.Rows - fg.FixedRows
+                                                     bcc = Not CType(f.Controls.Find("SplitContainer1", True)(0), SplitContainer).Panel1Collapsed
+                                                     Return Ui.Click(f, "cmdCancel")
+                                                 End Function)
+                Dim cancel As Boolean
+                dlg.Display(New ReplyHandler(), cancel)
+                IsTrue(rows > 0, "recipients shown for " & subject)
+                AreEqual(subject = "Newsletter December", bcc, "Bcc warning for " & subject)
+            Next
+        Finally
+            addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
+        End Try
+    End Sub
+
+    <Test()>
     Shared Sub AddressListMatchesEntriesAndDomainPatterns()
         Dim app As New Application()
         Dim list As New AddressList(AddressListEnum.Blacklist)
@@ -117,6 +162,9 @@ Friend Class ReplyTests
         IsTrue(list.AddressExists("info@news.example.net"), "% stored as *")
         IsTrue(Not list.AddressExists("  "), "empty")
         AreEqual("", app.ValidateAddress(Nothing), "Nothing")
+        list.Remove(1)
+        AreEqual(0, list.Count, "plain entry removed by its position")
+        AreEqual(2, list.CountSubstring, "patterns kept")
     End Sub
 
     <Test()>

@@ -15,13 +15,13 @@ Friend Class Ui
     End Class
 
     ''' <summary>
-    ''' Runs the action on the form of type T that shows, from inside its modal loop, until the
+    ''' Runs the action on the form of type T that shows last, from inside its modal loop, until the
     ''' action returns True (it returns False while the form is not ready).
     ''' </summary>
     Friend Shared Function WhenShown(Of T As Form)(ByVal action As Func(Of T, Boolean)) As Timer
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, Sub()
-                                   Dim f = System.Windows.Forms.Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
+                                   Dim f = System.Windows.Forms.Application.OpenForms.OfType(Of T)().LastOrDefault(Function(x) x.Visible)
                                    If f Is Nothing Then Return
                                    timer.Stop()
                                    If Not action(f) Then timer.Start()
