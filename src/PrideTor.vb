@@ -151,8 +151,9 @@ Partial Friend Class PrideTor
          End If
       End Function
       ''' <summary>
-      ''' Tries three default-constructed encodings in a fixed order, UTF-32 before UTF-16 whose
-      ''' preamble begins the UTF-32 one, and returns the first whose GetPreamble bytes begin the data. An encoding with an empty preamble can never match
+      ''' Tries three default-constructed encodings in a fixed order, UTF-32 first because the
+      ''' UTF-16 preamble begins the UTF-32 one, and returns the first whose GetPreamble bytes
+      ''' begin the data. An encoding with an empty preamble can never match
       ''' because of the length check below. Empty data returns Nothing.
       ''' </summary>
       Friend Shared Function DetectEncodingFromBom(data As Byte()) As System.Text.Encoding
