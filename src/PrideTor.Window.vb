@@ -13,16 +13,16 @@ Partial Friend Class PrideTor
         Private Const GW_CHILD As Integer = 5
         Private Const GWL_HWNDPARENT As Integer = -8
 
-        Private Const W_SETTEXT As Integer = &HC
+        Private Const WM_SETTEXT As Integer = &HC
         Private Const WM_GETTEXT As Integer = &HD
-        Private Const W_GETTEXTLENGTH As Integer = &HE
-        Private Const W_SETREDRAW As Integer = &HB
+        Private Const WM_GETTEXTLENGTH As Integer = &HE
+        Private Const WM_SETREDRAW As Integer = &HB
         Private Const WM_WININICHANGE As Integer = &H1A
-        Private Const W_KEYDOWN As Integer = &H100
-        Private Const W_KEYUP As Integer = &H101
-        Private Const E_GETSEL As Integer = &HB0
-        Private Const E_SETSEL As Integer = &HB1
-        Private Const E_REPLACESEL As Integer = &HC2
+        Private Const WM_KEYDOWN As Integer = &H100
+        Private Const WM_KEYUP As Integer = &H101
+        Private Const EM_GETSEL As Integer = &HB0
+        Private Const EM_SETSEL As Integer = &HB1
+        Private Const EM_REPLACESEL As Integer = &HC2
         Private Const LB_GETCARETINDEX As Integer = &H19F
 
         Private Const HWND_TOP As Integer = 0

@@ -117,7 +117,7 @@ Friend Partial Class PrideTor
 
         End Function
         ''' <summary>
-        ''' Fills a buffer of W_KEYDOWN null characters and lets GetClassNameA write into it. It
+        ''' Fills a buffer of WM_KEYDOWN null characters and lets GetClassNameA write into it. It
         ''' keeps only the first lRst characters, the count the call reports, so the trailing nulls
         ''' are dropped. A zero count, including on failure, gives "".
         ''' </summary>
@@ -126,8 +126,8 @@ Friend Partial Class PrideTor
             Dim lRst As Integer
             Dim sClassName As String
 
-            sClassName = New String(Chr(0), W_KEYDOWN)
-            lRst = GetClassNameA(lHwnd, sClassName, W_KEYDOWN)
+            sClassName = New String(Chr(0), WM_KEYDOWN)
+            lRst = GetClassNameA(lHwnd, sClassName, WM_KEYDOWN)
             If lRst > 0 Then
                 Return sClassName.Substring(0, lRst)
             End If
@@ -226,7 +226,7 @@ Friend Partial Class PrideTor
 
         End Function
         ''' <summary>
-        ''' Returns early for a dead handle. Otherwise it sends E_GETSEL with both parameters 0; the
+        ''' Returns early for a dead handle. Otherwise it sends EM_GETSEL with both parameters 0; the
         ''' start is the low word of the result and the end its high word.
         ''' </summary>
         Friend Shared Sub GetSelectedPosition(ByVal lHwnd As Integer, ByRef lStartPos As Integer, ByRef lEndPos As Integer)
@@ -238,7 +238,7 @@ Friend Partial Class PrideTor
                 Return
             End If
 
-            iRst = SendMessageByLongA(lHwnd, E_GETSEL, 0, 0)
+            iRst = SendMessageByLongA(lHwnd, EM_GETSEL, 0, 0)
             lStartPos = iRst And &HFFFF
             lEndPos = (iRst >> 16) And &HFFFF
 
@@ -275,13 +275,13 @@ Friend Partial Class PrideTor
         End Function
 
         ''' <summary>
-        ''' Sends W_GETTEXTLENGTH without the IsWindow check the other wrappers make. Callers such
+        ''' Sends WM_GETTEXTLENGTH without the IsWindow check the other wrappers make. Callers such
         ''' as GetText do that check first.
         ''' </summary>
         Friend Shared Function GetTextLength(ByVal hWnd As Integer) As Integer
 
             Dim sEv As Integer
-            sEv = SendMessageByLongA(hWnd, W_GETTEXTLENGTH, 0, 0)
+            sEv = SendMessageByLongA(hWnd, WM_GETTEXTLENGTH, 0, 0)
             Return sEv
         End Function
         ''' <summary>
@@ -308,7 +308,7 @@ Friend Partial Class PrideTor
 
         End Function
         ''' <summary>
-        ''' Works like GetClassName, with the same W_KEYDOWN-sized buffer, so text longer than that
+        ''' Works like GetClassName, with the same WM_KEYDOWN-sized buffer, so text longer than that
         ''' buffer comes back cut short. Use GetText when the full text of a control is needed.
         ''' </summary>
         Friend Shared Function GetWindowText(ByVal lHwnd As Integer) As String
@@ -316,8 +316,8 @@ Friend Partial Class PrideTor
             Dim lRst As Integer
             Dim sWinText As String
 
-            sWinText = New String(Chr(0), W_KEYDOWN)
-            lRst = GetWindowTextA(lHwnd, sWinText, W_KEYDOWN)
+            sWinText = New String(Chr(0), WM_KEYDOWN)
+            lRst = GetWindowTextA(lHwnd, sWinText, WM_KEYDOWN)
             If lRst > 0 Then
                 Return sWinText.Substring(0, lRst)
             End If
@@ -387,7 +387,7 @@ Friend Partial Class PrideTor
 
         End Function
         ''' <summary>
-        ''' Sends E_REPLACESEL with wParam 0 and the new text. The text replaces whatever is
+        ''' Sends EM_REPLACESEL with wParam 0 and the new text. The text replaces whatever is
         ''' currently selected in the edit control, or is inserted at the caret when nothing is
         ''' selected.
         ''' </summary>
@@ -395,7 +395,7 @@ Friend Partial Class PrideTor
 
             Dim iRet As Integer
             If IsWindowA(hWnd) Then
-                iRet = SendMessageByStringA(hWnd, E_REPLACESEL, 0, sText)
+                iRet = SendMessageByStringA(hWnd, EM_REPLACESEL, 0, sText)
             Else
                 Return 0
             End If
@@ -450,13 +450,13 @@ Friend Partial Class PrideTor
         Friend Shared Sub SendKeyDown(ByVal hWnd As Integer, ByVal VirtualKey As Integer)
 
             If IsWindow(hWnd) = 0 Then Return
-            SendMessageByLongA(hWnd, W_KEYDOWN, VirtualKey, 0)
+            SendMessageByLongA(hWnd, WM_KEYDOWN, VirtualKey, 0)
 
         End Sub
         Friend Shared Sub SendKeyUp(ByVal hWnd As Integer, ByVal VirtualKey As Integer)
 
             If IsWindow(hWnd) = 0 Then Return
-            SendMessageByLongA(hWnd, W_KEYUP, VirtualKey, 0)
+            SendMessageByLongA(hWnd, WM_KEYUP, VirtualKey, 0)
 
         End Sub
         Friend Shared Sub SendMouseClick(ByVal hWnd As Integer, ByRef eButton As Integer)
@@ -466,14 +466,14 @@ Friend Partial Class PrideTor
 
         End Sub
         ''' <summary>
-        ''' Sends E_SETSEL with start 0 and end -1. The range runs from the first character to the
+        ''' Sends EM_SETSEL with start 0 and end -1. The range runs from the first character to the
         ''' end of the text.
         ''' </summary>
         Friend Shared Function SetSelection(ByVal hWnd As Integer) As Integer
             Dim iRst As Integer
 
             If IsWindow(hWnd) Then
-                iRst = SendMessageByLongA(hWnd, E_SETSEL, 0, -1)
+                iRst = SendMessageByLongA(hWnd, EM_SETSEL, 0, -1)
             Else
                 Return 0
             End If
@@ -492,7 +492,7 @@ Friend Partial Class PrideTor
             Return lRst
         End Function
         ''' <summary>
-        ''' bUnlock False sends W_SETREDRAW with wParam 0, so the window stops repainting. True
+        ''' bUnlock False sends WM_SETREDRAW with wParam 0, so the window stops repainting. True
         ''' sends 1, which turns repainting back on. Calls should come in pairs around a batch of
         ''' changes, because a window left with 0 does not repaint.
         ''' </summary>
@@ -501,9 +501,9 @@ Friend Partial Class PrideTor
             Dim iRet As Integer
             If IsWindow(lHwnd) Then
                 If bUnlock = False Then
-                    iRet = SendMessageByLongA(lHwnd, W_SETREDRAW, 0, 0)
+                    iRet = SendMessageByLongA(lHwnd, WM_SETREDRAW, 0, 0)
                 Else
-                    iRet = SendMessageByLongA(lHwnd, W_SETREDRAW, 1, 0)
+                    iRet = SendMessageByLongA(lHwnd, WM_SETREDRAW, 1, 0)
                 End If
             Else
                 Return 0
@@ -515,7 +515,7 @@ Friend Partial Class PrideTor
 
             Dim iRet As Integer
             If IsWindowA(hWnd) Then
-                iRet = SendMessageByStringA(hWnd, W_SETTEXT, 0, sText)
+                iRet = SendMessageByStringA(hWnd, WM_SETTEXT, 0, sText)
             Else
                 Return 0
             End If
