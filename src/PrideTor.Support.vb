@@ -388,7 +388,7 @@ Partial Friend Class PrideTor
             Try
                 ' Reads the Path value under the OUTLOOK.EXE App Paths key of the local-machine
                 ' hive. Any failure gives an empty string in the report.
-                Return PrideTor.Registry.GetValueString(PrideTor.Registry.LocaleMachine.Key, "Software\Microsoft\Windows\CurrentVersion\App Paths\OUTLOOK.EXE", "Path")
+                Return PrideTor.Registry.GetValueString(PrideTor.Registry.LocalMachine.Key, "Software\Microsoft\Windows\CurrentVersion\App Paths\OUTLOOK.EXE", "Path")
             Catch
                 Return ""
             End Try

@@ -66,7 +66,7 @@ Partial Class PrideTor
 
     Partial Friend Class Registry
         ''' <summary>Key of the machine-wide part of the settings database.</summary>
-        Friend Class LocaleMachine
+        Friend Class LocalMachine
             Friend Shared ReadOnly Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine
         End Class
     End Class
