@@ -21,7 +21,7 @@ Friend Class PrideTorFlexGrid
 		Friend Sub TurnOff(ByVal fg As C1FlexGridClassic)
 			Try
 				If Not fg Is Nothing Then
-					If fg.Redraw <> 0 Then
+					If fg.Redraw <> RedrawSettings.flexRDNone Then
 						fg.Redraw = RedrawSettings.flexRDNone
 						_fg = fg
 						_TurnedOff = True
