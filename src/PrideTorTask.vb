@@ -280,7 +280,7 @@ Friend Class PrideTorTask
             ''' This always returns True, as every task here does, so a retry happens only when the
             ''' file call throws. The final failure propagates out of Read or Write.
             ''' </summary>
-            Public Function DoExecute(ByVal Repeat As Integer, Optional ByVal data As Object = Nothing) As Boolean Implements IRepeaterCallback.DoExecute
+            Public Function DoExecute(ByVal Attempt As Integer, Optional ByVal data As Object = Nothing) As Boolean Implements IRepeaterCallback.DoExecute
                 _Content = _File.Read(_ShareRead)
                 Return True
             End Function
@@ -311,7 +311,7 @@ Friend Class PrideTorTask
                 _Repeater.RunTask(_Repeat, Me, , , _WaitMinMs, _WaitMaxMs)
             End Sub
 
-            Public Function DoExecute(ByVal Repeat As Integer, Optional ByVal data As Object = Nothing) As Boolean Implements IRepeaterCallback.DoExecute
+            Public Function DoExecute(ByVal Attempt As Integer, Optional ByVal data As Object = Nothing) As Boolean Implements IRepeaterCallback.DoExecute
                 _File.Write(_Content, _Append)
                 Return True
             End Function
@@ -377,7 +377,7 @@ Friend Class PrideTorTask
                 Return _Content
             End Function
 
-            Public Function DoExecute(ByVal Repeat As Integer, Optional ByVal data As Object = Nothing) As Boolean Implements IRepeaterCallback.DoExecute
+            Public Function DoExecute(ByVal Attempt As Integer, Optional ByVal data As Object = Nothing) As Boolean Implements IRepeaterCallback.DoExecute
                 _Content = _File.Read()
                 Return True
             End Function
@@ -407,7 +407,7 @@ Friend Class PrideTorTask
                 _Repeater.RunTask(_Repeat, Me, , , _WaitMinMs, _WaitMaxMs)
             End Sub
 
-            Public Function DoExecute(ByVal Repeat As Integer, Optional ByVal data As Object = Nothing) As Boolean Implements IRepeaterCallback.DoExecute
+            Public Function DoExecute(ByVal Attempt As Integer, Optional ByVal data As Object = Nothing) As Boolean Implements IRepeaterCallback.DoExecute
                 _File.Write(_Content, _Append)
                 Return True
             End Function
@@ -491,7 +491,7 @@ Friend Class PrideTorTask
                 _Repeater.RunTask(_Repeat, Me, , , _WaitMinMs, _WaitMaxMs)
                 Return _File
             End Function
-            Public Function DoExecute(ByVal Repeat As Integer, Optional ByVal data As Object = Nothing) As Boolean Implements IRepeaterCallback.DoExecute
+            Public Function DoExecute(ByVal Attempt As Integer, Optional ByVal data As Object = Nothing) As Boolean Implements IRepeaterCallback.DoExecute
                 _File = New PrideTor.IniFileShared(_Fullname)
                 Return True
             End Function
@@ -514,7 +514,7 @@ Friend Class PrideTorTask
             Friend Sub Write()
                 _Repeater.RunTask(_Repeat, Me, , , _WaitMinMs, _WaitMaxMs)
             End Sub
-            Public Function DoExecute(ByVal Repeat As Integer, Optional ByVal data As Object = Nothing) As Boolean Implements IRepeaterCallback.DoExecute
+            Public Function DoExecute(ByVal Attempt As Integer, Optional ByVal data As Object = Nothing) As Boolean Implements IRepeaterCallback.DoExecute
                 _File.Save()
                 Return True
             End Function
@@ -530,11 +530,11 @@ Friend Class PrideTorTask
     End Class
 
     ''' <summary>
-    ''' Return True to end the retries and False to try again after a wait. Repeat is the attempt
+    ''' Return True to end the retries and False to try again after a wait. Attempt is the attempt
     ''' number starting at 1, and a thrown exception also counts as a failed attempt.
     ''' </summary>
     Friend Interface IRepeaterCallback
-        Function DoExecute(ByVal Repeat As Integer, Optional ByVal data As Object = Nothing) As Boolean
+        Function DoExecute(ByVal Attempt As Integer, Optional ByVal data As Object = Nothing) As Boolean
     End Interface
 
 End Class
