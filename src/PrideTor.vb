@@ -315,7 +315,7 @@ Partial Friend Class PrideTor
       ''' 3, while the stored Name stays "Ann".
       ''' </summary>
       Friend Function Add(Name As String) As Integer
-         Dim NewItemInserted As Boolean = False
+         Dim ItemFound As Boolean = False
          Dim ActualItem As ListItem = Nothing
          ' CountOf lowercases the same way, which keeps both lookups consistent.
          Dim LowName As String = Name.ToLower
@@ -325,11 +325,11 @@ Partial Friend Class PrideTor
             If ActualItem.LowerName = LowName Then
                ' The flag is set when an existing item matches; ActualItem keeps pointing at that
                ' item for the increment below.
-               NewItemInserted = True
+               ItemFound = True
                Exit For
             End If
          Next
-         If Not NewItemInserted Then
+         If Not ItemFound Then
             ' When the list is full, capacity grows by half the current count, e.g. 20 items at
             ' capacity 20 raise it to 30. A capacity of 0 skips this and leaves growth to
             ' List.Add.
@@ -879,12 +879,12 @@ Partial Friend Class PrideTor
          Dim endStart As String = ""
          Dim endEnd As String = ""
          Dim leadingComplete As String = ""
-         Dim newFilename As String = ""
+         Dim existingName As String = ""
          Dim files() As IO.FileInfo = Nothing
          Dim p As Integer
          Dim searchedLeading As String = ""
          Dim searchedEnd As String = ""
-         Dim counterStart As String = ""
+         Dim counterText As String = ""
          Dim c As Integer
          Dim l As Integer
          Dim baseFile As PrideTor.File = Nothing
@@ -915,14 +915,14 @@ Partial Friend Class PrideTor
             ' 4.
             p = endStart.Length
             For i As Integer = 0 To files.Length - 1
-               newFilename = files(i).Name
+               existingName = files(i).Name
                ' Only file names ending in the suffix count; text between the markers that is not
                ' a number counts as 0.
-               If newFilename.ToLower.EndsWith(endStart) Then
-                  c = newFilename.LastIndexOf(searchedLeading) + searchedLeading.Length
-                  l = newFilename.Length
-                  counterStart = newFilename.Substring(c, l - c - p)
-                  If Convert.StringToInteger(counterStart) > counter Then counter = Convert.StringToInteger(counterStart)
+               If existingName.ToLower.EndsWith(endStart) Then
+                  c = existingName.LastIndexOf(searchedLeading) + searchedLeading.Length
+                  l = existingName.Length
+                  counterText = existingName.Substring(c, l - c - p)
+                  If Convert.StringToInteger(counterText) > counter Then counter = Convert.StringToInteger(counterText)
                End If
             Next
             ' The counter starts at 0, so matching files without a readable number still lead to
