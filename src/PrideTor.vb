@@ -117,7 +117,6 @@ Partial Friend Class PrideTor
          Dim date1 As Date
          Dim lcidOK As Integer
          Dim fpOK As System.IFormatProvider
-         Dim sr As String = ""
          ' The current culture's LCID decides which fallback cultures are still worth trying, so
          ' no culture is parsed twice.
          lcidOK = Globalization.CultureInfo.CurrentCulture.LCID
@@ -757,7 +756,6 @@ Partial Friend Class PrideTor
                                          delim As String) As String
          Dim q As String = """"
          Dim qq As String = q & q
-         Dim qqq As String = qq & q
          If csv.Length > 0 Then
             If (csv.IndexOf(delim) > -1 OrElse
                 csv.IndexOf(vbCr) > -1 OrElse
@@ -858,9 +856,8 @@ Partial Friend Class PrideTor
       ''' result is False on every path.
       ''' </summary>
       Friend Shared Function Start(FullName As String) As Boolean
-         Dim p As System.Diagnostics.Process
          Try
-            If Exists(FullName) Then p = System.Diagnostics.Process.Start(FullName)
+            If Exists(FullName) Then System.Diagnostics.Process.Start(FullName)
          Catch ex As Exception
             Log.WriteMsg(ex)
          End Try
@@ -877,8 +874,6 @@ Partial Friend Class PrideTor
          Dim leading As String = ""
          Dim counter As Integer
          Dim endStart As String = ""
-         Dim endEnd As String = ""
-         Dim leadingComplete As String = ""
          Dim existingName As String = ""
          Dim files() As IO.FileInfo = Nothing
          Dim p As Integer
@@ -901,7 +896,6 @@ Partial Friend Class PrideTor
          ' Name includes the extension, so for Report.txt the prefix is "Report.txt [" and the
          ' suffix "].txt", giving names such as Report.txt [1].txt.
          leading = baseFile.Name & searchedLeading
-         leadingComplete = leading
          endStart = searchedEnd & baseFile.Extension.ToLower
          files = dir.GetFiles(leading & "*")
          ' With no numbered files yet, the plain name is returned if requested and still free;
@@ -929,7 +923,7 @@ Partial Friend Class PrideTor
             ' 1.
             counter += 1
          End If
-         Return Path & leadingComplete & counter & endStart
+         Return Path & leading & counter & endStart
       End Function
       ''' <summary>
       ''' Replaces each of the eight listed characters with ReplaceBy, e.g. a:b?c becomes a_b_c; an
