@@ -91,10 +91,7 @@ Friend Partial Class PrideTor
         End Function
         Friend Shared Function FindWindow(ByVal sClassName As String, ByVal sCaption As String) As Integer
 
-            Dim lHwnd As Integer
-
-            lHwnd = _FindWindow(sClassName, sCaption)
-            Return lHwnd
+            Return _FindWindow(sClassName, sCaption)
         End Function
 
         ''' <summary>
@@ -110,10 +107,7 @@ Friend Partial Class PrideTor
         End Sub
         Friend Shared Function GetChildWindow(ByVal lHwnd As Integer) As Integer
 
-            Dim iId As Integer
-
-            iId = GetWindow(lHwnd, GW_CHILD)
-            Return iId
+            Return GetWindow(lHwnd, GW_CHILD)
 
         End Function
         ''' <summary>
@@ -155,74 +149,47 @@ Friend Partial Class PrideTor
         End Function
         Friend Shared Function GetDesktopWindow() As Integer
 
-            Dim lHwnd As Integer
-
-            lHwnd = GetDesktopWindowA()
-            Return lHwnd
+            Return GetDesktopWindowA()
 
         End Function
         Friend Shared Function GetFirstSibling(ByVal lHwnd As Integer) As Integer
 
-            Dim iId As Integer
-
-            iId = GetWindow(lHwnd, GW_HWNDFIRST)
-            Return iId
+            Return GetWindow(lHwnd, GW_HWNDFIRST)
 
         End Function
         Friend Shared Function GetFocus() As Integer
 
-            Dim lHwnd As Integer
-
-            lHwnd = GetFocusA()
-            Return lHwnd
+            Return GetFocusA()
 
         End Function
         Friend Shared Function GetForegroundWindow() As Integer
 
-            Dim lHwnd As Integer
-
-            lHwnd = GetForegroundWindowA()
-            Return lHwnd
+            Return GetForegroundWindowA()
 
         End Function
         Friend Shared Function GetLastSibling(ByVal lHwnd As Integer) As Integer
 
-            Dim iId As Integer
-
-            iId = GetWindow(lHwnd, GW_HWNDLAST)
-            Return iId
+            Return GetWindow(lHwnd, GW_HWNDLAST)
 
         End Function
         Friend Shared Function GetNextSibling(ByVal lHwnd As Integer) As Integer
 
-            Dim iId As Integer
-
-            iId = GetWindow(lHwnd, GW_HWNDNEXT)
-            Return iId
+            Return GetWindow(lHwnd, GW_HWNDNEXT)
 
         End Function
         Friend Shared Function GetOwnerWindow(ByVal lHwnd As Integer) As Integer
 
-            Dim iId As Integer
-
-            iId = GetWindow(lHwnd, GW_OWNER)
-            Return iId
+            Return GetWindow(lHwnd, GW_OWNER)
 
         End Function
         Friend Shared Function GetParent(ByVal lHwnd As Integer) As Integer
 
-            Dim lRst As Integer
-
-            lRst = GetParentA(lHwnd)
-            Return lRst
+            Return GetParentA(lHwnd)
 
         End Function
         Friend Shared Function GetPreviousSibling(ByVal lHwnd As Integer) As Integer
 
-            Dim iId As Integer
-
-            iId = GetWindow(lHwnd, GW_HWNDPREV)
-            Return iId
+            Return GetWindow(lHwnd, GW_HWNDPREV)
 
         End Function
         ''' <summary>
@@ -290,9 +257,7 @@ Friend Partial Class PrideTor
         ''' process.
         ''' </summary>
         Friend Shared Function GetThreadProcessId(ByVal hWnd As Integer, ByRef ProcId As Integer) As Integer
-            Dim Tid As Integer
-            Tid = GetWindowThreadProcessId(hWnd, ProcId)
-            Return Tid
+            Return GetWindowThreadProcessId(hWnd, ProcId)
         End Function
         ''' <summary>
         ''' Declared without Shared, unlike every other member here, so it can only be called
@@ -301,10 +266,7 @@ Friend Partial Class PrideTor
         ''' </summary>
         Friend Function GetWindowRect(ByVal lHwnd As Integer, ByRef lpRect As RECT) As Integer
 
-            Dim lRst As Integer
-
-            lRst = GetWindowRectA(lHwnd, lpRect)
-            Return lRst
+            Return GetWindowRectA(lHwnd, lpRect)
 
         End Function
         ''' <summary>
@@ -329,16 +291,11 @@ Friend Partial Class PrideTor
         ''' </summary>
         Friend Shared Function IsWindow(ByVal lHwnd As Integer) As Integer
 
-            Dim lRst As Integer
-            lRst = IsWindowA(lHwnd)
-            Return lRst
+            Return IsWindowA(lHwnd)
         End Function
         Friend Shared Function IsWindowVisible(ByVal lHwnd As Integer) As Integer
 
-            Dim lRst As Integer
-
-            lRst = IsWindowVisibleA(lHwnd)
-            Return lRst
+            Return IsWindowVisibleA(lHwnd)
         End Function
         ''' <summary>
         ''' Like the other guarded wrappers below, it returns 0 when the handle is not a window.
@@ -486,10 +443,7 @@ Friend Partial Class PrideTor
         ''' </summary>
         Friend Shared Function SetParent(ByVal hWndChild As Integer, ByVal hWndNewParent As Integer) As Integer
 
-            Dim lRst As Integer
-
-            lRst = SetParentA(hWndChild, hWndNewParent)
-            Return lRst
+            Return SetParentA(hWndChild, hWndNewParent)
         End Function
         ''' <summary>
         ''' bUnlock False sends WM_SETREDRAW with wParam 0, so the window stops repainting. True
@@ -546,10 +500,7 @@ Friend Partial Class PrideTor
 
         Friend Shared Function SetWindowPos(ByVal hWnd As Integer, ByVal hWndInsertAfter As Integer, ByVal x As Integer, ByVal y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal wFlags As Integer) As Integer
 
-            Dim lRst As Integer
-
-            lRst = SetWindowPosA(hWnd, hWndInsertAfter, x, y, cx, cy, wFlags)
-            Return lRst
+            Return SetWindowPosA(hWnd, hWndInsertAfter, x, y, cx, cy, wFlags)
 
         End Function
 
@@ -585,10 +536,8 @@ Friend Partial Class PrideTor
         ''' </summary>
         Friend Shared Function WinIniChange(ByVal hWnd As Integer) As Integer
             Dim s As String = "AddSigToReplyNote" & vbNullChar
-            Dim i As Integer
             If hWnd = 0 Then hWnd = HWND_BROADCAST
-            i = SendMessageByRefStringA(hWnd, WM_WININICHANGE, 0, s)
-            Return i
+            Return SendMessageByRefStringA(hWnd, WM_WININICHANGE, 0, s)
         End Function
 
 #End Region
