@@ -30,7 +30,6 @@ Friend Partial Class PrideTor
         ''' </summary>
         Friend Shared Function FindChildClassName(ByVal lHwnd As Integer, ByVal sFind As String) As Integer
 
-            Dim lRst As Integer
             Dim strTitle As String
             Dim lFoundHwnd As Integer
             Dim sFindLike As String
@@ -57,7 +56,6 @@ Friend Partial Class PrideTor
         ''' </summary>
         Friend Shared Function FindChildWindowText(ByVal lHwnd As Integer, ByVal sFind As String) As Integer
 
-            Dim lRst As Integer
             Dim strTitle As String
             Dim lFoundHwnd As Integer
             Dim sFindLike As String
@@ -199,7 +197,6 @@ Friend Partial Class PrideTor
         Friend Shared Sub GetSelectedPosition(ByVal lHwnd As Integer, ByRef lStartPos As Integer, ByRef lEndPos As Integer)
 
             Dim iRst As Integer
-            Dim lVal As Integer
 
             If IsWindow(lHwnd) = 0 Then
                 Return
@@ -221,7 +218,6 @@ Friend Partial Class PrideTor
 
             Dim iRst As Integer
             Dim iLen As Integer
-            Dim sRst As Integer
             Dim sText As String
 
             If IsWindow(hWnd) = 0 Then
@@ -563,7 +559,6 @@ Friend Partial Class PrideTor
             Dim c As Control
             Dim s As String
             Dim frm As Form
-            Dim ctrls As Controls
 
             frm = F.Formular
 
@@ -727,11 +722,9 @@ Friend Partial Class PrideTor
         ''' controls are labelled.
         ''' </summary>
         Friend Shared Sub LabelControls(ByVal F As IControlResource, ByVal tp As ToolTip)
-            Dim c As Control
             Dim d As ControlDescription
             Dim s As String
             Dim frm As Form
-            Dim ctrls As Controls
 
             Try
                 frm = F.Formular
@@ -808,7 +801,6 @@ Friend Partial Class PrideTor
         Private Shared Sub LabelControl(ByVal F As IControlResource, ByVal Controls As System.Windows.Forms.Control.ControlCollection, ByVal tp As ToolTip)
             Dim c As System.Windows.Forms.Control = Nothing
             Dim d As ControlDescription
-            Dim s As String
             Dim IsMenu As Boolean
             Dim IsToolB As Boolean
             Dim MS As MenuStrip = Nothing
@@ -985,7 +977,6 @@ Friend Partial Class PrideTor
         Friend Shared Sub LabelGridColumns(ByVal F As IControlResource, ByVal fg As Object, ByVal tp As ToolTip)
             Dim d As GridColDescription
             Dim i As Integer
-            Dim a() As String
 
             Try
                 d = fg.Tag
@@ -1011,7 +1002,7 @@ Friend Partial Class PrideTor
         ''' </summary>
         Friend Shared Sub LabelComboBox(ByVal F As IControlResource, ByVal c As ComboBox, ByVal tp As ToolTip)
             Dim i As Integer
-            Dim a() As String, s As String, d As GridColDescription
+            Dim d As GridColDescription
 
             Try
                 d = c.Tag
