@@ -30,7 +30,7 @@ Friend Partial Class PrideTor
         ''' </summary>
         Friend Shared Function FindChildClassName(ByVal lHwnd As Integer, ByVal sFind As String) As Integer
 
-            Dim strTitle As String
+            Dim strClassName As String
             Dim lFoundHwnd As Integer
             Dim sFindLike As String
 
@@ -38,8 +38,8 @@ Friend Partial Class PrideTor
             If lFoundHwnd Then
                 sFindLike = sFind.ToLower()
                 Do
-                    strTitle = GetClassName(lFoundHwnd)
-                    If strTitle.ToLower() = sFindLike Then
+                    strClassName = GetClassName(lFoundHwnd)
+                    If strClassName.ToLower() = sFindLike Then
                         Return lFoundHwnd
                     End If
                     lFoundHwnd = GetWindow(lFoundHwnd, GW_HWNDNEXT)
