@@ -28,9 +28,6 @@ Partial Friend Class PrideTor
         Friend Function CreateSupportRequest(Optional ByVal LicenseInfo As String = "", Optional ByVal CustomerInfo As String = "", Optional ByVal ErrorDescription As String = "") As SupportMail
 
             Dim downloaded As String = ""
-            Dim LastInstallDate As String = ""
-            Dim LicenseID As String = ""
-            Dim LocalInstallDate As String = ""
 
             Try
 
@@ -154,8 +151,6 @@ Partial Friend Class PrideTor
             Dim objMsHelper As Object = Nothing
             Dim objMsRecipient As Object = Nothing
             Dim objMsRecipients As Object = Nothing
-
-            Dim EmptyAddress As String = ""
 
             objMsMail = CType(_MsOutlookApp.CreateItem(Microsoft.Office.Interop.Outlook.OlItemType.olMailItem), Microsoft.Office.Interop.Outlook.MailItem)
 
