@@ -27,7 +27,7 @@ Partial Friend Class PrideTor
         ''' </summary>
         Friend Function CreateSupportRequest(Optional ByVal LicenseInfo As String = "", Optional ByVal CustomerInfo As String = "", Optional ByVal ErrorDescription As String = "") As SupportMail
 
-            Dim downloaded As String = ""
+            Dim strBody As String = ""
 
             Try
 
@@ -41,48 +41,48 @@ Partial Friend Class PrideTor
                 ' GetResource(1) is the localized problem heading. Its text depends on
                 ' PrideTor.Language.Offset, so with an offset the Select does not know, the
                 ' heading is empty.
-                downloaded = "-----------------------------" & GetResource(1) & "-----------------------------"
-                downloaded = downloaded & ControlChars.CrLf & ControlChars.CrLf & ControlChars.CrLf
-                downloaded = downloaded & ErrorDescription
-                downloaded = downloaded & ControlChars.CrLf & ControlChars.CrLf & ControlChars.CrLf
-                downloaded = downloaded & "------------------------------------------------------------------------------" & ControlChars.CrLf
-                downloaded = downloaded & "System Info:" & ControlChars.CrLf
+                strBody = "-----------------------------" & GetResource(1) & "-----------------------------"
+                strBody = strBody & ControlChars.CrLf & ControlChars.CrLf & ControlChars.CrLf
+                strBody = strBody & ErrorDescription
+                strBody = strBody & ControlChars.CrLf & ControlChars.CrLf & ControlChars.CrLf
+                strBody = strBody & "------------------------------------------------------------------------------" & ControlChars.CrLf
+                strBody = strBody & "System Info:" & ControlChars.CrLf
 
-                downloaded = downloaded & "Windows User Name: " & App.GetUserName & ControlChars.CrLf
-                downloaded = downloaded & "Outlook User Name: " & _rdSession.CurrentUser.Name & ControlChars.CrLf
+                strBody = strBody & "Windows User Name: " & App.GetUserName & ControlChars.CrLf
+                strBody = strBody & "Outlook User Name: " & _rdSession.CurrentUser.Name & ControlChars.CrLf
                 ' CustomerInfo is inserted as is, on its own line, with no label.
-                downloaded = downloaded & CustomerInfo & ControlChars.CrLf
-                downloaded = downloaded & ThisApp.DisplayName & " Version: " & App.GetVersion(True, True) & " (" & LicenseInfo & ")" & ControlChars.CrLf
-                downloaded = downloaded & "Outlook Version: " & OutlookVersion() & ControlChars.CrLf
-                downloaded = downloaded & "STSMAPI Version: " & _rdSession.Version & ControlChars.CrLf
-                downloaded = downloaded & "Windows Version: " & WindowsVersion() & ControlChars.CrLf
+                strBody = strBody & CustomerInfo & ControlChars.CrLf
+                strBody = strBody & ThisApp.DisplayName & " Version: " & App.GetVersion(True, True) & " (" & LicenseInfo & ")" & ControlChars.CrLf
+                strBody = strBody & "Outlook Version: " & OutlookVersion() & ControlChars.CrLf
+                strBody = strBody & "STSMAPI Version: " & _rdSession.Version & ControlChars.CrLf
+                strBody = strBody & "Windows Version: " & WindowsVersion() & ControlChars.CrLf
 
                 ' LoadedStores starts with its own "Default store" line, so the store list begins
                 ' on the line after this label.
-                downloaded = downloaded & ControlChars.CrLf & "Loaded stores: " & ControlChars.CrLf & LoadedStores() & ControlChars.CrLf
+                strBody = strBody & ControlChars.CrLf & "Loaded stores: " & ControlChars.CrLf & LoadedStores() & ControlChars.CrLf
 
-                downloaded = downloaded & "Outlook Profile: " & _rdSession.ProfileName & ControlChars.CrLf
+                strBody = strBody & "Outlook Profile: " & _rdSession.ProfileName & ControlChars.CrLf
                 ' This call also runs UserOnline, which queries the Exchange version and resets
                 ' _olConnectMode and _ExchangePresent.
-                downloaded = downloaded & "Outlook Mode: " & OutlookModeAsString() & ControlChars.CrLf
-                downloaded = downloaded & "Exchange Version: " & GetExchangeVersion() & ControlChars.CrLf
+                strBody = strBody & "Outlook Mode: " & OutlookModeAsString() & ControlChars.CrLf
+                strBody = strBody & "Exchange Version: " & GetExchangeVersion() & ControlChars.CrLf
 
-                downloaded = downloaded & "UI Language ID: " & UILangID() & ControlChars.CrLf & ControlChars.CrLf
+                strBody = strBody & "UI Language ID: " & UILangID() & ControlChars.CrLf & ControlChars.CrLf
 
-                downloaded = downloaded & "Addin Installation Folder: " & My.Application.Info.DirectoryPath & ControlChars.CrLf & ControlChars.CrLf
-                downloaded = downloaded & "Outlook Installation Folder: " & GetOutlookInstallationFolder() & ControlChars.CrLf & ControlChars.CrLf
-                downloaded = downloaded & "Error Log File Location: " & PrideTor.Log.Fullname & ControlChars.CrLf & ControlChars.CrLf
+                strBody = strBody & "Addin Installation Folder: " & My.Application.Info.DirectoryPath & ControlChars.CrLf & ControlChars.CrLf
+                strBody = strBody & "Outlook Installation Folder: " & GetOutlookInstallationFolder() & ControlChars.CrLf & ControlChars.CrLf
+                strBody = strBody & "Error Log File Location: " & PrideTor.Log.Fullname & ControlChars.CrLf & ControlChars.CrLf
 
                 ' ConnectedAddins puts a line break before each add-in description, so the list
                 ' starts on the line below this label.
-                downloaded = downloaded & "Connected COM Addins: " & ConnectedAddins() & ControlChars.CrLf & ControlChars.CrLf
+                strBody = strBody & "Connected COM Addins: " & ConnectedAddins() & ControlChars.CrLf & ControlChars.CrLf
 
                 'sanitize
-                downloaded = Replace(downloaded, vbNullChar, "")
+                strBody = Replace(strBody, vbNullChar, "")
 
                 ' Resource 2 is the localized "Support Request" subject. True asks CreateEmail to
                 ' attach the log file if it exists.
-                Return CreateEmail(GetResource(2), downloaded, True)
+                Return CreateEmail(GetResource(2), strBody, True)
 
             Finally
                 ' Clearing the fields in Finally drops the COM references even when building the
@@ -101,38 +101,38 @@ Partial Friend Class PrideTor
         ''' </summary>
         Friend Function CreateQuoteRequest(ByVal LicenseInfo As String, ByVal CustomerInfo As String, ByVal LastLicensedVersion As String, ByVal RunningVersion As String, ByVal LicenseId As String, ByVal LicenseDate As Nullable(Of Date)) As SupportMail
 
-            Dim downloaded As String = ""
+            Dim strBody As String = ""
 
             Try
 
                 _MsOutlookApp = PrideTor.Outlook.MsOutlook
 
-                downloaded = ControlChars.CrLf & ControlChars.CrLf
-                downloaded = downloaded & GetResource(7)
-                downloaded = downloaded & ControlChars.CrLf & ControlChars.CrLf
+                strBody = ControlChars.CrLf & ControlChars.CrLf
+                strBody = strBody & GetResource(7)
+                strBody = strBody & ControlChars.CrLf & ControlChars.CrLf
 
                 ' Formatting happens before the license ID and the later lines are appended, so
                 ' curly braces in that later text are never read as format items. Example: "5.1"
                 ' and "6.0" produce "Update from version 5.1 to version 6.0".
-                downloaded = String.Format(downloaded, LastLicensedVersion, RunningVersion)
+                strBody = String.Format(strBody, LastLicensedVersion, RunningVersion)
 
-                downloaded = downloaded & GetResource(4) & LicenseId
-                downloaded = downloaded & ControlChars.CrLf
+                strBody = strBody & GetResource(4) & LicenseId
+                strBody = strBody & ControlChars.CrLf
 
                 ' The nullable license date goes through a String conversion before
                 ' PrideTor.Convert.DateTimeToString formats it as day.month.year hour:minute.
-                downloaded = downloaded & GetResource(8) & PrideTor.Convert.DateTimeToString(CType(LicenseDate, String), "dd.MM.yyyy HH:mm")
-                downloaded = downloaded & ControlChars.CrLf
+                strBody = strBody & GetResource(8) & PrideTor.Convert.DateTimeToString(CType(LicenseDate, String), "dd.MM.yyyy HH:mm")
+                strBody = strBody & ControlChars.CrLf
 
-                downloaded = downloaded & ThisApp.DisplayName & " Version: " & App.GetVersion(True, False) & " (" & LicenseInfo & ")" & ControlChars.CrLf
+                strBody = strBody & ThisApp.DisplayName & " Version: " & App.GetVersion(True, False) & " (" & LicenseInfo & ")" & ControlChars.CrLf
                 ' This uses PrideTor.Outlook.Version directly instead of the OutlookVersion
                 ' helper, which needs the Outlook application field to be set.
-                downloaded = downloaded & "Outlook Version: " & PrideTor.Outlook.Version & ControlChars.CrLf
+                strBody = strBody & "Outlook Version: " & PrideTor.Outlook.Version & ControlChars.CrLf
 
                 'The zero character, Chr(0), strikes all kind of mischief, it terminates strings without any warning when you copy it to the clipboard or during a Windows API function call. 
-                downloaded = downloaded.Replace(vbNullChar, "")
+                strBody = strBody.Replace(vbNullChar, "")
 
-                Return CreateEmail(GetResource(6), downloaded, False)
+                Return CreateEmail(GetResource(6), strBody, False)
 
             Finally
                 _MsOutlookApp = Nothing
