@@ -187,12 +187,12 @@ Partial Friend Class PrideTor
 
             Dim retval As String = ""
 
-            Dim intLanguageOffset As Integer = 0
+            Dim intResourceID As Integer = 0
 
             If Tag <> 0 Then
-                intLanguageOffset = Tag + PrideTor.Language.Offset
+                intResourceID = Tag + PrideTor.Language.Offset
 
-                Select Case intLanguageOffset
+                Select Case intResourceID
                     Case 10001
                         retval = "Description to reproduce the problem:"
                     Case 10002
@@ -241,8 +241,8 @@ Partial Friend Class PrideTor
             Dim blnPST As Boolean
 
             Try
-                Dim objRDFolders As Microsoft.Office.Interop.Outlook.Folders
-                Dim objRDFolder As Microsoft.Office.Interop.Outlook.Folder
+                Dim objMsFolders As Microsoft.Office.Interop.Outlook.Folders
+                Dim objMsFolder As Microsoft.Office.Interop.Outlook.Folder
                 Dim objRDStores As Redemption.RDOStores
                 Dim objRDStore As Redemption.RDOStore
                 Dim objRDAccount As Redemption.RDOAccount
@@ -262,19 +262,19 @@ Partial Friend Class PrideTor
                 If (PrideTor.Outlook.MsSession IsNot Nothing) Then
                     ' Each top-level folder of the Outlook namespace is the root of one store, so
                     ' walking these folders and reading StoreID visits every store once.
-                    objRDFolders = PrideTor.Outlook.MsSession.Folders
+                    objMsFolders = PrideTor.Outlook.MsSession.Folders
 
-                    For i = 1 To objRDFolders.Count
-                        objRDFolder = CType(objRDFolders.Item(i), Microsoft.Office.Interop.Outlook.Folder)
+                    For i = 1 To objMsFolders.Count
+                        objMsFolder = CType(objMsFolders.Item(i), Microsoft.Office.Interop.Outlook.Folder)
 
-                        With objRDFolder
+                        With objMsFolder
                             Try
                                 ' Entry IDs are compared through the session rather than as plain
                                 ' strings, so two different ID forms of the same store still count
                                 ' as equal.
-                                If (_rdSession.CompareEntryIDs(objRDFolder.StoreID, strDefaultID) = False) Then
-                                    If IsStoreLoaded(objRDFolder.StoreID) Then
-                                        objRDStore = _rdSession.GetStoreFromID(objRDFolder.StoreID)
+                                If (_rdSession.CompareEntryIDs(objMsFolder.StoreID, strDefaultID) = False) Then
+                                    If IsStoreLoaded(objMsFolder.StoreID) Then
+                                        objRDStore = _rdSession.GetStoreFromID(objMsFolder.StoreID)
                                         With objRDStore
                                             If .StoreKind = Redemption.TxStoreKind.skPstAnsi OrElse .StoreKind = Redemption.TxStoreKind.skPstUnicode Then
                                                 ' On Outlook version 9 the account check is skipped
@@ -452,8 +452,8 @@ Partial Friend Class PrideTor
         ''' exception occurs, the function ends with its default value, False.
         ''' </summary>
         Private Function UserOnline() As Boolean
-            Dim sID As String = ""
-            Dim objStoreKind As Redemption.RDOStore
+            Dim sExchangeVersion As String = ""
+            Dim objRDStore As Redemption.RDOStore
             Dim blnValue As Boolean = False
 
             Try
@@ -461,20 +461,20 @@ Partial Friend Class PrideTor
                 _ExchangePresent = False
                 Dim objRDStores As Redemption.RDOStores = _rdSession.Stores
                 For i As Integer = 1 To objRDStores.Count
-                    objStoreKind = objRDStores.Item(i)
-                    If objStoreKind.StoreKind = Redemption.TxStoreKind.skDelegateExchangeMailbox OrElse _
-                        objStoreKind.StoreKind = Redemption.TxStoreKind.skPrimaryExchangeMailbox OrElse _
-                        objStoreKind.StoreKind = Redemption.TxStoreKind.skPublicFolders Then
+                    objRDStore = objRDStores.Item(i)
+                    If objRDStore.StoreKind = Redemption.TxStoreKind.skDelegateExchangeMailbox OrElse _
+                        objRDStore.StoreKind = Redemption.TxStoreKind.skPrimaryExchangeMailbox OrElse _
+                        objRDStore.StoreKind = Redemption.TxStoreKind.skPublicFolders Then
                         _ExchangePresent = True
                         Exit For
                     End If
                 Next
                 '... get the Exchange server version
                 If _ExchangePresent Then
-                    sID = GetExchangeVersion()
+                    sExchangeVersion = GetExchangeVersion()
                 End If
 
-                objStoreKind = _rdSession.Stores.DefaultStore
+                objRDStore = _rdSession.Stores.DefaultStore
                 ' Version 9 reads the store's own offline property. Version 10 uses
                 ' Namespace.Offline. Later versions also use the Exchange version to tell cached
                 ' from offline. Any other version is reported as IllegalMode and counts as
@@ -482,12 +482,12 @@ Partial Friend Class PrideTor
                 Select Case PrideTor.Outlook.Version
                     Case 9
                         ' the MAPI property PR_STORE_OFFLINE of the default store tells whether it is offline
-                        If objStoreKind.StoreKind = Redemption.TxStoreKind.skPrimaryExchangeMailbox Then
+                        If objRDStore.StoreKind = Redemption.TxStoreKind.skPrimaryExchangeMailbox Then
                             ' Only a primary Exchange mailbox as default store reads the property
                             ' here. Any other store kind leaves blnValue False, so the user counts
                             ' as online.
-                            blnValue = CType(objStoreKind(PR_STORE_OFFLINE), Boolean)
-                        ElseIf objStoreKind.StoreKind = Redemption.TxStoreKind.skPstAnsi OrElse objStoreKind.StoreKind = Redemption.TxStoreKind.skPstUnicode Then
+                            blnValue = CType(objRDStore(PR_STORE_OFFLINE), Boolean)
+                        ElseIf objRDStore.StoreKind = Redemption.TxStoreKind.skPstAnsi OrElse objRDStore.StoreKind = Redemption.TxStoreKind.skPstUnicode Then
                             '... if we are here the user has at least one PST file and that would cause the below to fail
                             'in this code path; so just set it false so that we can determine the users online state.
                             blnValue = False
@@ -515,7 +515,7 @@ Partial Friend Class PrideTor
                                 ' version was readable and Outlook reports offline, the mode
                                 ' becomes IllegalMode. A readable version while online leaves the
                                 ' mode Online.
-                                If sID = "0.0.0.0" Then
+                                If sExchangeVersion = "0.0.0.0" Then
                                     If blnValue Then
                                         _olConnectMode = OL2003ConnectionMode.Offline
                                     Else
