@@ -643,18 +643,14 @@ Partial Class PrideTor
         ''' <summary>Dateiname (ohne Pfad)</summary>
         Friend Shared ReadOnly Property FileName() As String
             Get
-                Dim s As String
-                s = _FileName
-                Return s
+                Return _FileName
             End Get
         End Property
 
         ''' <summary>Logdateipfad</summary>
         Friend Shared ReadOnly Property Path() As String
             Get
-                Dim s As String
-                s = _Path
-                Return s
+                Return _Path
             End Get
         End Property
 
