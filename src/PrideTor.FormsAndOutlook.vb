@@ -226,7 +226,7 @@ Partial Class PrideTor
                     _LastHeight = _Form.Height
                     ' Position is only taken in the normal state, so the bounds of a maximized
                     ' window are not kept as the place to restore to.
-                    If _WinState = 0 Then
+                    If _WinState = FormWindowState.Normal Then
                         _LastLeft = _Form.Left
                         _LastTop = _Form.Top
                     End If
@@ -341,7 +341,7 @@ Partial Class PrideTor
                 _WinState = _Form.WindowState
                 _LastWidth = _Form.Width
                 _LastHeight = _Form.Height
-                If _WinState = 0 Then
+                If _WinState = FormWindowState.Normal Then
                     _LastLeft = _Form.Left
                     _LastTop = _Form.Top
                 End If
