@@ -15,23 +15,23 @@ Partial Class PrideTor
             Friend CaptionParams As String()
             Friend ToolTip As Integer = 0
 
-            Friend Sub New(ByVal sCaption As Integer)
+            Friend Sub New(ByVal iCaption As Integer)
                 MyBase.New()
-                Caption = sCaption
+                Caption = iCaption
             End Sub
-            Friend Sub New(ByVal sCaption As Integer, ByVal sToolTip As Integer)
+            Friend Sub New(ByVal iCaption As Integer, ByVal iToolTip As Integer)
                 MyBase.New()
-                Caption = sCaption
-                ToolTip = sToolTip
+                Caption = iCaption
+                ToolTip = iToolTip
             End Sub
             ''' <summary>
             ''' Stores the ParamArray itself as CaptionParams, so a call with no trailing strings
             ''' yields an empty array, not Nothing.
             ''' </summary>
-            Friend Sub New(ByVal sCaption As Integer, ByVal sToolTip As Integer, ByVal ParamArray ar() As String)
+            Friend Sub New(ByVal iCaption As Integer, ByVal iToolTip As Integer, ByVal ParamArray ar() As String)
                 MyBase.New()
-                Caption = sCaption
-                ToolTip = sToolTip
+                Caption = iCaption
+                ToolTip = iToolTip
                 CaptionParams = ar
             End Sub
 
@@ -47,10 +47,10 @@ Partial Class PrideTor
             ''' The tooltip number comes first because a ParamArray must be the last parameter; all
             ''' the trailing numbers become the captions, in order.
             ''' </summary>
-            Friend Sub New(ByVal sToolTip As Integer, ByVal ParamArray sCaption() As Integer)
+            Friend Sub New(ByVal iToolTip As Integer, ByVal ParamArray iCaption() As Integer)
                 MyBase.New()
-                Caption = sCaption
-                ToolTip = sToolTip
+                Caption = iCaption
+                ToolTip = iToolTip
             End Sub
 
         End Class
@@ -659,17 +659,17 @@ Partial Class PrideTor
         Friend Shared Function ItemIsOpened(ByVal Item As Object) As Boolean
             Dim eid, eid2 As String
             Dim Ins As Microsoft.Office.Interop.Outlook.Inspector
-            Dim Items As Microsoft.Office.Interop.Outlook.Inspectors
+            Dim Inspectors As Microsoft.Office.Interop.Outlook.Inspectors
             Dim it As Object
             Dim i As Integer
             Try
                 eid = CType(Item.EntryId, String).ToLower
                 eid2 = ""
                 it = Nothing
-                Items = MsOutlook.Inspectors
+                Inspectors = MsOutlook.Inspectors
                 Ins = Nothing
-                For i = 1 To Items.Count
-                    Ins = Items.Item(i)
+                For i = 1 To Inspectors.Count
+                    Ins = Inspectors.Item(i)
                     it = Ins.CurrentItem
                     eid2 = CType(it.EntryId, String).ToLower
                     If eid = eid2 Then Return True
