@@ -128,8 +128,7 @@ Partial Class PrideTor
             CreateMapiTable = CreateObject(PROG_ID & "sfTable")
         End Function
         Friend Shared Function CreateMapiUtils() As Redemption.MAPIUtils
-            Dim Table As Redemption.MAPIUtils = CreateObject(PROG_ID & "sfUtils")
-            CreateMapiUtils = Table
+            CreateMapiUtils = CreateObject(PROG_ID & "sfUtils")
         End Function
 
 
@@ -574,11 +573,11 @@ Partial Class PrideTor
             If TypeOf Data Is Integer Then
                 If Data = PropDoesNotExist Then
                 Else
-                    Value = CType(Data, Object)
+                    Value = Data
                     Return True
                 End If
             ElseIf Not Data Is Nothing Then
-                Value = (CType(Data, Object))
+                Value = Data
                 Return True
             End If
             Value = Nothing

@@ -601,13 +601,11 @@ Partial Class PrideTor
             Dim Store As Microsoft.Office.Interop.Outlook.Store = Nothing
             Dim Folders As Microsoft.Office.Interop.Outlook.Folders = Nothing
             Dim Folder As Microsoft.Office.Interop.Outlook.Folder = Nothing
-            Dim full, s As String
+            Dim s As String
             Dim i As Integer
             Dim b As Boolean
             Dim Ar() As String
-            full = ""
             s = ""
-            full = Path
             Path = Path.Replace("\", "/")
             While Path.StartsWith("/")
                 Path = Path.Substring(1)

@@ -186,7 +186,7 @@ Friend Class PrideTorOutlook
                     End If
 
                     actual = ActualVersion.Split(".")
-                    last = LastVersion.ToString.Split(".")
+                    last = LastVersion.Split(".")
                     For cnt As Integer = 0 To actual.Length - 1
                         Dim Actual_No As Integer
                         Dim Last_No As Integer
