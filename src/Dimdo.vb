@@ -179,7 +179,7 @@ Partial Class PrideTor
         Friend Shared Function FolderIsDefaultFolder(ByVal Folder As Redemption.RDOFolder, ByVal FolderType As Redemption.rdoDefaultFolders, Optional ByVal DefaultStoreOnly As Boolean = True) As Boolean
             Try
                 If Not Folder Is Nothing Then
-                    Dim IsDefaultFolder As Redemption.RDOFolder
+                    Dim DefaultFolder As Redemption.RDOFolder
                     Dim MsgStore As Redemption.RDOStore = Nothing
 
                     'Verify whether the folder passed is the default folder of this type
@@ -188,10 +188,10 @@ Partial Class PrideTor
                     Else
                         MsgStore = Folder.Store
                     End If
-                    IsDefaultFolder = MsgStore.GetDefaultFolder(FolderType)
+                    DefaultFolder = MsgStore.GetDefaultFolder(FolderType)
                     ' Entry IDs are lower-cased before comparing, so hex strings that differ only
                     ' in case still match.
-                    Return (Folder.EntryID.ToLower = IsDefaultFolder.EntryID.ToLower)
+                    Return (Folder.EntryID.ToLower = DefaultFolder.EntryID.ToLower)
                 End If
             Catch e As Exception
                 PrideTor.Log.WriteMsg(e)
@@ -357,14 +357,14 @@ Partial Class PrideTor
         ''' </summary>
         Friend Shared Function GetRdoFolder(ByVal OLFolder As Object) As Redemption.RDOFolder
             Dim Id As String = ""
-            Dim iStore As String = ""
+            Dim StoreId As String = ""
 
             If Not OLFolder Is Nothing Then
                 With OLFolder
                     Id = .EntryId
-                    iStore = .StoreID
+                    StoreId = .StoreID
                 End With
-                Return Dimdo.Session.GetFolderFromID(Id, iStore)
+                Return Dimdo.Session.GetFolderFromID(Id, StoreId)
             End If
         End Function
         ''' <summary>
@@ -391,17 +391,17 @@ Partial Class PrideTor
         Friend Shared Function GetRdoMessage(ByVal Item As Object) As Redemption.RDOMail
             Dim Id As String = ""
             Dim oParent As Object = Nothing
-            Dim sParent As String = ""
+            Dim sStore As String = ""
 
             If Not Item Is Nothing Then
                 Id = Item.EntryId
                 oParent = Item.Parent
                 If Not oParent Is Nothing Then
-                    sParent = oParent.StoreID
+                    sStore = oParent.StoreID
                 End If
                 If Id.Length > 0 Then
-                    If sParent.Length > 0 Then
-                        Return Dimdo.Session.GetMessageFromID(Id, sParent)
+                    If sStore.Length > 0 Then
+                        Return Dimdo.Session.GetMessageFromID(Id, sStore)
                     Else
                         Return Dimdo.Session.GetMessageFromID(Id)
                     End If
