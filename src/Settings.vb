@@ -3,9 +3,9 @@
 ''' domain list from the common folder, and the blacklist and BCC list from the user folder.
 ''' </summary>
 Friend Class Settings
-  Private Const INI2_NAME As String = "blacklist.txt"
-  Private Const INI3_NAME As String = "myaddresses.txt"
-  Private Const INI4_NAME As String = "mydomains.txt"
+  Private Const BLACKLIST_NAME As String = "blacklist.txt"
+  Private Const BCCLIST_NAME As String = "myaddresses.txt"
+  Private Const MYDOMAINS_NAME As String = "mydomains.txt"
 
 #Region "File I/O"
   Private _Path As String = PrideTor.Folder.GetFolderCommonAppData
@@ -328,7 +328,7 @@ Friend Class Settings
     raInternal = 3
   End Enum
 
-  Private Const INI_NAME As String = "settings.xml"
+  Private Const SETTINGS_NAME As String = "settings.xml"
 
   Private _changed As Boolean
   Friend Property Changed() As Boolean
@@ -367,7 +367,7 @@ Friend Class Settings
     End Set
   End Property
   Friend Function IsReadOnly() As Boolean
-    Return Me.IsReadOnly(PrideTor.Folder.GetFolderCommonAppData() & INI_NAME)
+    Return Me.IsReadOnly(PrideTor.Folder.GetFolderCommonAppData() & SETTINGS_NAME)
   End Function
   ''' <summary>
   ''' An empty name counts as writable.
@@ -399,7 +399,7 @@ Friend Class Settings
     Dim FileName As String
     Dim File As PrideTor.File
     Dim AppDataFolder = PrideTor.Folder.GetFolderCommonAppData
-    FileName = AppDataFolder & INI_NAME
+    FileName = AppDataFolder & SETTINGS_NAME
     File = New PrideTor.File(FileName)
     Value = ""
     Dim Temp As String = ""
@@ -428,7 +428,7 @@ Friend Class Settings
       End If
 
       'Get MyDomains
-      FileName = AppDataFolder & INI4_NAME
+      FileName = AppDataFolder & MYDOMAINS_NAME
       ' This block sits inside the settings.xml check, so the domain file is read only when
       ' settings.xml exists in the common folder.
       If PrideTor.File.Exists(FileName) Then
@@ -454,7 +454,7 @@ Friend Class Settings
     Dim FileName As String
     Dim File As PrideTor.File
     Dim AppDataFolder = PrideTor.Folder.GetFolderUserAppData
-    FileName = AppDataFolder & INI2_NAME
+    FileName = AppDataFolder & BLACKLIST_NAME
     File = New PrideTor.File(FileName)
     Value = ""
     Dim Temp As String = ""
@@ -475,7 +475,7 @@ Friend Class Settings
       End If
     End If
     'Get BccList
-    FileName = AppDataFolder & INI3_NAME
+    FileName = AppDataFolder & BCCLIST_NAME
     If PrideTor.File.Exists(FileName) Then
       File = New PrideTor.File(FileName)
       Value = File.Read(True)
@@ -620,7 +620,7 @@ Friend Class Settings
   Private Sub WriteSettings_Common()
     Dim FileName As String
     Dim AppDataFolder = PrideTor.Folder.GetFolderCommonAppData
-    FileName = AppDataFolder & INI_NAME
+    FileName = AppDataFolder & SETTINGS_NAME
     ' The common folder is created before saving, in case it does not exist yet.
     PrideTor.Directory.Create(AppDataFolder)
     Dim Version As New Version2(Me)
@@ -632,7 +632,7 @@ Friend Class Settings
     Dim i As Integer
     Dim FileName As String
     Dim AppDataFolder = PrideTor.Folder.GetFolderUserAppData
-    FileName = AppDataFolder & INI2_NAME
+    FileName = AppDataFolder & BLACKLIST_NAME
     Dim File As PrideTor.File = New PrideTor.File(FileName)
     Dim Value As String = ""
     With Me._BlackList
@@ -651,7 +651,7 @@ Friend Class Settings
     Dim i As Integer
     Dim FileName As String
     Dim AppDataFolder = PrideTor.Folder.GetFolderUserAppData
-    FileName = AppDataFolder & INI3_NAME
+    FileName = AppDataFolder & BCCLIST_NAME
     Dim File As PrideTor.File = New PrideTor.File(FileName)
     Dim Value As String = ""
     With Me._BccList
@@ -668,7 +668,7 @@ Friend Class Settings
     Dim i As Integer
     Dim FileName As String
     Dim AppDataFolder = PrideTor.Folder.GetFolderCommonAppData
-    FileName = AppDataFolder & INI4_NAME
+    FileName = AppDataFolder & MYDOMAINS_NAME
     Dim File As PrideTor.File = New PrideTor.File(FileName)
     Dim Value As String = ""
     With Me._MyDomainList
@@ -1184,7 +1184,7 @@ Friend Class Settings
     Private Const ATTR_PromptForAddressType As String = "PromptForAddressType"
     Private Const ATTR_MaxRecipients As String = "MaxRecipients"
     Private Const ATTR_PromptForBCC As String = "PromptForBCC"
-    Private Const ATTR_SendBCC As String = "BCCSendAllowed"
+    Private Const ATTR_BCCSendAllowed As String = "BCCSendAllowed"
     Private Const ATTR_ShowRibbon As String = "ShowRibbon"
     Private Const ATTR_SupportMailAddress As String = "SupportMailAddress"
     Private Const ATTR_DisableWhenOptions As String = "DisableWhenOptions"
@@ -1277,7 +1277,7 @@ Friend Class Settings
         ' This must be applied after PromptForBCC. A file with both entries set to 0 loads as
         ' PromptForBCC True and BCCSendAllowed False, because this setter turns the prompt back
         ' on.
-        MyNode = Settings.GetNodeValueByName(MyElement, ATTR_SendBCC)
+        MyNode = Settings.GetNodeValueByName(MyElement, ATTR_BCCSendAllowed)
         If MyNode IsNot Nothing Then
           Value = MyNode.InnerText
           If Value.Length > 0 Then
@@ -1605,7 +1605,7 @@ Friend Class Settings
         ele2.InnerText = CType(PrideTor.Convert.Abs(.PromptForBCC), String)
         ele1.AppendChild(ele2)
 
-        ele2 = Doc.CreateElement(Settings.Version2.ATTR_SendBCC)
+        ele2 = Doc.CreateElement(Settings.Version2.ATTR_BCCSendAllowed)
         ele2.InnerText = CType(PrideTor.Convert.Abs(.BCCSendAllowed), String)
         ele1.AppendChild(ele2)
 
