@@ -374,8 +374,8 @@ Friend Class Settings
   ''' </summary>
   Friend Function IsReadOnly(ByVal Fullname As String) As Boolean
     If Fullname.Length > 0 Then
-      Dim Register As PrideTor.File = New PrideTor.File(Fullname)
-      Return Not PrideTor.Folder.UserCanCreateOrEditFile(Register.Directory.FullName, Register.Name)
+      Dim File As PrideTor.File = New PrideTor.File(Fullname)
+      Return Not PrideTor.Folder.UserCanCreateOrEditFile(File.Directory.FullName, File.Name)
     Else
       Return False
     End If
@@ -684,32 +684,32 @@ Friend Class Settings
 #End Region
 #Region "Init values"
   ''' <summary>
-  ''' Seeds the blacklist and BCC list with the current user's address and display name, plus every
-  ''' proxy address when HasContactProperty is True. Errors are logged, and whatever was appended so
+  ''' Seeds the blacklist and BCC list with the current user's address and SMTP address, plus every
+  ''' proxy address when HasProxyAddresses is True. Errors are logged, and whatever was appended so
   ''' far stays.
   ''' </summary>
   Private Sub InitAddressLists()
     Dim CurrentUserProperName As String
     Dim CurrentUserAddress As String
-    Dim AddressList As Microsoft.VisualBasic.Collection
-    Dim HasContactProperty As Boolean
-    Dim DisplayName As String
+    Dim ProxyAddresses As Microsoft.VisualBasic.Collection
+    Dim HasProxyAddresses As Boolean
+    Dim SmtpAddress As String
     Dim Address As String
     Dim Item As PrideTor.Dimdo.ProxyAddress
 
     Try
       CurrentUserProperName = ""
       CurrentUserAddress = ""
-      DisplayName = ""
+      SmtpAddress = ""
       Address = ""
-      AddressList = Nothing
+      ProxyAddresses = Nothing
       'Get current user values
-      PrideTor.Dimdo.GetCurrentUserAddresses(CurrentUserProperName, CurrentUserAddress, DisplayName, HasContactProperty, AddressList)
+      PrideTor.Dimdo.GetCurrentUserAddresses(CurrentUserProperName, CurrentUserAddress, SmtpAddress, HasProxyAddresses, ProxyAddresses)
       Me._BlackList.Append(CurrentUserAddress)
-      Me._BlackList.Append(DisplayName)
+      Me._BlackList.Append(SmtpAddress)
       Me._BccList.Append(CurrentUserAddress)
-      Me._BccList.Append(DisplayName)
-      Address = DisplayName
+      Me._BccList.Append(SmtpAddress)
+      Address = SmtpAddress
       Me._MyDomainList.GetDomainFromEmailAddress(Address)
       ' Address is checked after the call, and only a non-empty result is added to the domain
       ' list.
@@ -717,12 +717,12 @@ Friend Class Settings
         Me._MyDomainList.Append(Address)
       End If
 
-      If HasContactProperty Then
+      If HasProxyAddresses Then
         Dim i As Integer
 
-        ' AddressList is a VB Collection, so it is indexed from 1.
-        For i = 1 To AddressList.Count
-          Item = CType(AddressList(i), PrideTor.Dimdo.ProxyAddress)
+        ' ProxyAddresses is a VB Collection, so it is indexed from 1.
+        For i = 1 To ProxyAddresses.Count
+          Item = CType(ProxyAddresses(i), PrideTor.Dimdo.ProxyAddress)
           Me._BlackList.Append(Item.Address)
           Me._BccList.Append(Item.Address)
         Next
@@ -1514,11 +1514,11 @@ Friend Class Settings
     ''' <summary>
     ''' A missing or empty child element keeps the button's current value.
     ''' </summary>
-    Private Sub SetButtonValues(ByVal cmdButton As ButtonList.Button, ByVal e3 As System.Xml.XmlElement)
+    Private Sub SetButtonValues(ByVal cmdButton As ButtonList.Button, ByVal btnElement As System.Xml.XmlElement)
       Dim NodeValue As String = ""
       Dim MyValue As System.Xml.XmlElement
 
-      MyValue = Settings.GetNodeValueByName(e3, ATTR_BtnCaption)
+      MyValue = Settings.GetNodeValueByName(btnElement, ATTR_BtnCaption)
       If MyValue IsNot Nothing Then
         NodeValue = MyValue.InnerText
         If NodeValue.Length > 0 Then
@@ -1526,7 +1526,7 @@ Friend Class Settings
         End If
       End If
 
-      MyValue = Settings.GetNodeValueByName(e3, ATTR_BtnDisplay)
+      MyValue = Settings.GetNodeValueByName(btnElement, ATTR_BtnDisplay)
       If MyValue IsNot Nothing Then
         NodeValue = MyValue.InnerText
         If NodeValue.Length > 0 Then
@@ -1534,7 +1534,7 @@ Friend Class Settings
         End If
       End If
 
-      MyValue = Settings.GetNodeValueByName(e3, ATTR_BtnIsDefault)
+      MyValue = Settings.GetNodeValueByName(btnElement, ATTR_BtnIsDefault)
       If MyValue IsNot Nothing Then
         NodeValue = MyValue.InnerText
         If NodeValue.Length > 0 Then
@@ -1542,7 +1542,7 @@ Friend Class Settings
         End If
       End If
 
-      MyValue = Settings.GetNodeValueByName(e3, ATTR_BtnShowTooltip)
+      MyValue = Settings.GetNodeValueByName(btnElement, ATTR_BtnShowTooltip)
       If MyValue IsNot Nothing Then
         NodeValue = MyValue.InnerText
         If NodeValue.Length > 0 Then
@@ -1550,7 +1550,7 @@ Friend Class Settings
         End If
       End If
 
-      MyValue = Settings.GetNodeValueByName(e3, ATTR_BtnTooltip)
+      MyValue = Settings.GetNodeValueByName(btnElement, ATTR_BtnTooltip)
       If MyValue IsNot Nothing Then
         NodeValue = MyValue.InnerText
         If NodeValue.Length > 0 Then
