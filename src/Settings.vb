@@ -1352,7 +1352,7 @@ Friend Class Settings
 
         DlgElement = Settings.GetNodeValueByName(MyElement, ATTR_DlgAdrList)
         If DlgElement IsNot Nothing Then
-          With CType(Me._parent.ReplyDlgAdrList, DlgAdrList)
+          With Me._parent.ReplyDlgAdrList
 
             MyButtonList = .Buttons
 
@@ -1423,7 +1423,7 @@ Friend Class Settings
         ' This uses the same layout as the address list dialog, without DisplayExtRecipsFirst.
         DlgElement = Settings.GetNodeValueByName(MyElement, ATTR_DlgSimple)
         If DlgElement IsNot Nothing Then
-          With CType(Me._parent.ReplyDlgSimple, DlgSimple)
+          With Me._parent.ReplyDlgSimple
 
             MyButtonList = .Buttons
 
