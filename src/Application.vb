@@ -33,8 +33,6 @@ Friend Class Application
     Friend Function DisplaySettings(Optional Owner As System.Windows.Forms.Form = Nothing) As DialogResult
         Dim dlg As frmOption = Nothing
 
-        Dim o As Settings = ThisApp.Settings
-
         Dim result As DialogResult = DialogResult.None
         Try
             ' The options dialog opens only when the licence check returns False; otherwise the

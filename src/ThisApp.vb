@@ -278,9 +278,7 @@ Partial Friend Class ThisApp
                 Return Nothing
             End If
 
-            Dim newItem As IOutlookItem = Nothing
-
-            Return newItem
+            Return Nothing
 
         End Function
         Friend Sub New(ByVal VBInspector As PrideTorOutlook.Inspector, ByVal CurrItem As PrideTor.IOutlookItem)
