@@ -32,14 +32,14 @@ Partial Friend Class ThisApp
 
         Friend Shared Function RibbonXml(ByVal RibbonID As String) As String
 
-            Dim GetVisible As Boolean = True
+            Dim IsReadWindow As Boolean = True
 
             Dim sXML As String = ""
 
             ' Ribbon ids are compared in lower case. Any ribbon not listed gets an empty string
             ' and so no customization.
             Select Case RibbonID.ToLower
-                Case "microsoft.outlook.explorer" : GetVisible = False
+                Case "microsoft.outlook.explorer" : IsReadWindow = False
                 Case "microsoft.outlook.mail.read", _
                     "microsoft.outlook.meetingrequest.read", _
                     "microsoft.outlook.post.read", _
@@ -48,14 +48,14 @@ Partial Friend Class ThisApp
                 Case Else : Return String.Empty
             End Select
             Dim stgs As Settings = ThisApp.Settings
-            Dim NoRibbon As Boolean = True
+            Dim ShowTab As Boolean = True
 
-            If GetVisible Then
-                NoRibbon = False
+            If IsReadWindow Then
+                ShowTab = False
             Else
-                ' A True NoRibbon means the tab is added. Read windows never get the tab, and the
+                ' A True ShowTab means the tab is added. Read windows never get the tab, and the
                 ' explorer gets it only when ShowExplorerCommandbar is set.
-                NoRibbon = stgs.ShowExplorerCommandbar
+                ShowTab = stgs.ShowExplorerCommandbar
             End If
             ' Version 14 and later load the 2009 schema; older versions get the 2006 one.
             If PrideTor.Outlook.Version >= 14 Then
@@ -71,7 +71,7 @@ Partial Friend Class ThisApp
             sXML &= "<command idMso='ReplyAll' onAction='MsoButtonClick' />"
             sXML &= "</commands>"
 
-            If NoRibbon Then
+            If ShowTab Then
 
                 sXML &= "<ribbon startFromScratch='false'>"
                 sXML &= "<tabs>"
