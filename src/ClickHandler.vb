@@ -236,8 +236,7 @@ Friend Class ClickHandler
 		Try
 			If Not IsSupportedItem() Then
 				'go to base class
-				CallbackReplyAll = False
-				Return CallbackReplyAll
+				Return False
 			End If
 			If PrideTorLicense.License.IsDemoExpiredOrLocked(False, True) Then
 				CallbackReplyAll = False
@@ -278,20 +277,20 @@ Friend Class ClickHandler
 	End Function
 
 	Private Sub Timer_Elapsed() Handles _Timer.Elapsed
-		Dim dummy = False
+		Dim silent = False
 		Dim fromInspector = False
-		Dim oInsp = Nothing
+		Dim oItem = Nothing
 		Dim oReply = Nothing
 		Try
 			_IgnoreClick = True
 			SetFirstSelected(Nothing)
 			' When not called from the command bar, the reply is built from the current item
-			' here. While dummy is True, errors are only logged and no message box is shown.
+			' here. While silent is True, errors are only logged and no message box is shown.
 			If Not _calledByCmdBar Then
-				dummy = True
-				oInsp = PrideTor.Outlook.GetCurrentItem(fromInspector)
-				If oInsp IsNot Nothing Then
-					oReply = oInsp.ReplyAll
+				silent = True
+				oItem = PrideTor.Outlook.GetCurrentItem(fromInspector)
+				If oItem IsNot Nothing Then
+					oReply = oItem.ReplyAll
 					If oReply IsNot Nothing Then
 						oReply.Display()
 						' The source window is closed, with its changes saved, only when the
@@ -299,13 +298,13 @@ Friend Class ClickHandler
 						' nonzero. Errors on closing are ignored.
 						If fromInspector AndAlso DoCloseOriginalMessage() Then
 							Try
-								oInsp.Close(Outlook.OlInspectorClose.olSave)
+								oItem.Close(Outlook.OlInspectorClose.olSave)
 							Catch ex As Exception
 							End Try
 						End If
 					End If
 				End If
-				dummy = False
+				silent = False
 				' The edit is applied only when a reply window was actually opened.
 				If oReply IsNot Nothing Then
 					_RhForTimer.EditReplyMessage()
@@ -318,7 +317,7 @@ Friend Class ClickHandler
 			End If
 		Catch ex As Exception
 			PrideTor.Log.WriteMsg(ex)
-			If Not dummy Then
+			If Not silent Then
 				MsgBox(ex.Message, MsgBoxStyle.Information)
 			End If
 		Finally
