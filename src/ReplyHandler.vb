@@ -203,7 +203,7 @@ Partial Friend Class ReplyHandler
     ''' </summary>
     Private Function ReceivedAsBCC() As Boolean
         Dim bccList As AddressList
-        Dim x As Boolean
+        Dim found As Boolean
         Dim i As Integer
 
         bccList = ThisApp.Settings.BccList
@@ -214,25 +214,25 @@ Partial Friend Class ReplyHandler
         For i = 1 To _Recipients.Count
             R = _Recipients.Item(i)
             If bccList.AddressExists(R.DisplayAddress) Then
-                x = True
+                found = True
                 Exit For
             End If
         Next
-        If x = False Then
+        If found = False Then
             For i = 1 To _Recipients.Count
                 R = _Recipients.Item(i)
                 ' Untersuchen, ob eine Verteilerliste auf der BCCliste steht
                 If R.SafeMembers Is Nothing = False Then
                     If ReceivedAsBCC_DistList(R) = False Then
-                        x = True
+                        found = True
                         Exit For
                     End If
                 End If
 
             Next
         End If
-        ' x means a match was found, so the result is inverted.
-        Return Not x
+        ' found means a match was found, so the result is inverted.
+        Return Not found
     End Function
     ''' <summary>
     ''' Returns False when a member matches the BCC list. Nested lists are searched only after no
@@ -241,7 +241,7 @@ Partial Friend Class ReplyHandler
     Private Function ReceivedAsBCC_DistList(R As Recipient) As Boolean
 
         Dim o As Object = Nothing
-        Dim x As Boolean
+        Dim found As Boolean
         Dim Temp As String = ""
         Dim bccList As AddressList
         Dim memberCount As Integer
@@ -265,7 +265,7 @@ Partial Friend Class ReplyHandler
                     Log.WriteMsg(ex)
                 End Try
                 If bccList.AddressExists(Temp) Then
-                    x = True
+                    found = True
                     Exit For
                 Else
                     Try
@@ -280,23 +280,23 @@ Partial Friend Class ReplyHandler
             Next
         End If
 
-        If x = False AndAlso DistLists.Count Then
+        If found = False AndAlso DistLists.Count Then
             For i = 1 To DistLists.Count
                 o = DistLists.Item(i)
                 ' Lists found inside a nested list are not expanded further.
                 If Not ReceivedAsBCC_DistListEmbedded(o) Then
-                    x = True
+                    found = True
                     Exit For
                 End If
             Next
         End If
 
-        Return Not x
+        Return Not found
     End Function
     Private Function ReceivedAsBCC_DistListEmbedded(DL As Object) As Boolean
         Dim bccList As AddressList
         Dim memberCount As Integer
-        Dim x As Boolean
+        Dim found As Boolean
         Dim Temp As String = ""
         Dim o As Object
         Dim Container As Object
@@ -318,11 +318,11 @@ Partial Friend Class ReplyHandler
                 Log.WriteMsg(ex)
             End Try
             If bccList.AddressExists(Temp) Then
-                x = True
+                found = True
                 Exit For
             End If
         Next
-        Return Not x
+        Return Not found
 
     End Function
     ''' <summary>
@@ -382,7 +382,7 @@ Partial Friend Class ReplyHandler
         cntExternal = _Recipients.CountExternalRecipients
         cntInternal = _Recipients.CountInternalRecipients
 
-        Dim Temp As Integer = cntExternal + cntInternal
+        Dim cntAll As Integer = cntExternal + cntInternal
         MaxCount = appSettings.MaxRecipients
 
         ' Only counts above MaxRecipients prompt. With a maximum of 10, 6 external and 5 internal
@@ -390,7 +390,7 @@ Partial Friend Class ReplyHandler
         ' maximum and prompts whenever both counts are non-zero.
         Select Case appSettings.PromptForAddressType
             Case Settings.raAddressType.raAlways
-                _doPrompt = Temp > MaxCount
+                _doPrompt = cntAll > MaxCount
             Case Settings.raAddressType.raExternal
                 _doPrompt = cntExternal > MaxCount
             Case Settings.raAddressType.raInternal
