@@ -101,7 +101,7 @@ Friend Class frmReplyAdrList
         Dim cc As Control.ControlCollection
         Dim i, row, col As Integer
         Dim app As Application
-        Dim sideBySide As AnchorStyles
+        Dim gridAnchor As AnchorStyles
 
         app = ThisApp.Application
         btns = dlg.Buttons
@@ -133,10 +133,10 @@ Friend Class frmReplyAdrList
         ' fills the freed space. Its anchor is restored afterwards. IsHiddenRecipient reads this
         ' collapsed state, so it also decides whether editing is allowed.
         If Not promptBCC Then
-            sideBySide = fg.Anchor
+            gridAnchor = fg.Anchor
             fg.Anchor = AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right Or AnchorStyles.Top
             SplitContainer1.Panel1Collapsed = True
-            fg.Anchor = sideBySide
+            fg.Anchor = gridAnchor
         Else
             SplitContainer1.Panel1Collapsed = False
         End If
@@ -148,7 +148,7 @@ Friend Class frmReplyAdrList
         app.SetButtonProps(btns.Item(cmdReplySelection.Name), cmdReplySelection, tip)
         app.SetButtonProps(btns.Item(cmdCancel.Name), cmdCancel, tip)
 
-        Dim col0, col2 As Boolean
+        Dim upperRowShown, lowerRowShown As Boolean
 
         ' List positions 1 to 3 go to the upper row (FlowPanel1) and later positions to the lower
         ' row. A row stays visible if any of its buttons has Display set.
@@ -167,7 +167,7 @@ Friend Class frmReplyAdrList
                     col = 0
                 End If
                 cc.SetChildIndex(formBtn, col)
-                If btn.Display Then col0 = True
+                If btn.Display Then upperRowShown = True
             Else
                 cc = FlowPanel2.Controls
                 ' Item 4 gets index 1 and every later item gets 0. Two lower-row buttons therefore
@@ -179,11 +179,11 @@ Friend Class frmReplyAdrList
                     col = 0
                 End If
                 cc.SetChildIndex(formBtn, col)
-                If btn.Display Then col2 = True
+                If btn.Display Then lowerRowShown = True
             End If
         Next
-        SplitContainer2.Panel1Collapsed = Not col0
-        SplitContainer2.Panel2Collapsed = Not col2
+        SplitContainer2.Panel1Collapsed = Not upperRowShown
+        SplitContainer2.Panel2Collapsed = Not lowerRowShown
 
         Dim cx, cy, cxDiff, cyDiff As Integer
 
@@ -240,7 +240,7 @@ Friend Class frmReplyAdrList
         ' The containers are anchored to the top so they neither move nor stretch. With Panel1
         ' collapsed the lower row sits at the top of SplitContainer2, so the strip removed is
         ' empty.
-        If Not col0 Then
+        If Not upperRowShown Then
             cy -= SplitContainer2.SplitterDistance
             Dim s1Anchor, s2Anchor, fgAnchor As AnchorStyles
             s1Anchor = SplitContainer1.Anchor
@@ -325,19 +325,19 @@ Friend Class frmReplyAdrList
 
     Private Sub ToggleCmdSelect()
         Dim row As Integer
-        Dim checked_found As Boolean
+        Dim unchecked_found As Boolean
 
         ' _toggleShowAll is False if any recipient row is unchecked, so the next cmdSelect click
         ' checks every row. Once all rows are checked, the next click unchecks them.
         For row = fg.FixedRows To fg.Rows - 1
             If fg.IsSubtotal(row) Then
             ElseIf fg.Cell(CellPropertySettings.flexcpChecked, row, col_Send) = CellCheckedSettings.flexUnchecked Then
-                checked_found = True
+                unchecked_found = True
                 Exit For
             End If
         Next
 
-        If checked_found Then
+        If unchecked_found Then
             _toggleShowAll = False
         Else
             _toggleShowAll = True

@@ -253,16 +253,16 @@ Friend Class frmReplySimple
     Private Function GetRecipientsToBeRemoved() As Microsoft.VisualBasic.Collection
 
         Dim i As Integer
-        Dim dde As Recipient
+        Dim rcpt As Recipient
         Dim recips As New Microsoft.VisualBasic.Collection
         With Me._ReplyHandler.Recipients
             ' Every recipient except the From entry is flagged on the recipient object itself and
             ' collected. Answering only the sender removes everyone else.
             For i = 1 To .Count
-                dde = .Item(i)
-                If dde.EmailAddressType <> Recipient.raEmailAddressType.raFrom Then
-                    dde.RemoveThisAddress = True
-                    recips.Add(dde)
+                rcpt = .Item(i)
+                If rcpt.EmailAddressType <> Recipient.raEmailAddressType.raFrom Then
+                    rcpt.RemoveThisAddress = True
+                    recips.Add(rcpt)
                 End If
             Next
         End With
