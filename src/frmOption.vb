@@ -14,8 +14,6 @@ Friend Class frmOption
 
 
     Friend Function Display(Optional ByVal parent As Object = Nothing, Optional ByVal owner As IWin32Window = Nothing) As DialogResult
-        Dim result As DialogResult = DialogResult.None
-
         Try
 
             _owner = owner
@@ -97,9 +95,7 @@ Friend Class frmOption
             ' here.
             EnableControls()
 
-            result = Me.ShowDialog(owner)
-
-            Return result
+            Return Me.ShowDialog(owner)
 
         Catch ex As Exception
             ' The form is closed before the exception is rethrown, so the caller gets the error
@@ -428,7 +424,7 @@ Friend Class frmOption
     ''' string. Every id assigned in Display needs a Case here in both language blocks.
     ''' </summary>
     Public Function GetResource(ByVal Tag As Integer) As String Implements PrideTor.IControlResource.GetResource
-        Dim offset As Integer = 0
+        Dim id As Integer = 0
         Dim text As String = ""
 
         If Tag <> 0 Then
@@ -436,8 +432,8 @@ Friend Class frmOption
             ' The English block sits 10000 above the German one, so an offset of 10000 selects
             ' English. For example, 2008 + 10000 = 12008 gives "Customize...". An offset of 0
             ' gives German.
-            offset = Tag + PrideTor.Language.Offset
-            Select Case offset
+            id = Tag + PrideTor.Language.Offset
+            Select Case id
 
                 Case Is = 2000
                     text = " Optionen - PrideTor ReplyAll"
