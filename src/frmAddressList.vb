@@ -87,8 +87,6 @@ Friend Class frmAddressList
         '************************************************************
         ' Display
         '************************************************************
-        Dim set1 As Settings = ThisApp.Settings
-        Dim c As String = ""
         Dim row As Integer
         Dim i As Integer
         Dim MaxKey As Integer
@@ -375,7 +373,7 @@ Friend Class frmAddressList
 
         Try
             Dim s As String = ""
-            Dim Left As String = ""
+            Dim address As String = ""
             Dim i As Integer
             Dim pA As String()
             Dim app As Application
@@ -389,9 +387,9 @@ Friend Class frmAddressList
                 gd.TurnOff(fg)
                 For i = 0 To pA.Length - 1
                     ' An empty result rejects the part. Only a non-empty result is added.
-                    Left = app.ValidateAddress(pA(i))
-                    If Left.Length > 0 Then
-                        addItem(Left)
+                    address = app.ValidateAddress(pA(i))
+                    If address.Length > 0 Then
+                        addItem(address)
                     End If
                 Next
 
