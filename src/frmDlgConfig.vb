@@ -100,7 +100,7 @@ Partial Friend Class frmDlgConfig
 
     Private Sub LabelCboOrder()
         Dim buttons As ButtonList = GetButtonList()
-        Dim current As Integer = buttons.Count
+        Dim endValue As Integer = buttons.Count
         Dim startValue As Integer
 
         With cboOrder.Items
@@ -110,7 +110,7 @@ Partial Friend Class frmDlgConfig
                 ' own group.
                 If cboControl.SelectedIndex < 3 Then
                     startValue = 1
-                    current = 3
+                    endValue = 3
                 Else
                     startValue = 4
                 End If
@@ -118,7 +118,7 @@ Partial Friend Class frmDlgConfig
                 startValue = 1
             End If
             .Clear()
-            For i As Integer = startValue To current
+            For i As Integer = startValue To endValue
                 .Add(i.ToString)
             Next
         End With
