@@ -3,16 +3,16 @@
 
 #End Region
 
-''' <summary>
-''' A never-reply or own-domain list. Plain entries are matched as a whole. Entries containing
-''' "*" are kept apart as lowercase Like patterns matched against the domain.
-''' </summary>
 Friend Enum AddressListEnum
     Blacklist
     BccList
     MyDomainList
 End Enum
 
+''' <summary>
+''' A never-reply or own-domain list. Plain entries are matched as a whole. Entries containing
+''' "*" are kept apart as lowercase Like patterns matched against the domain.
+''' </summary>
 Friend Class AddressList
 
     Private _IsStart As Boolean = False

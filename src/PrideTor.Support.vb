@@ -612,9 +612,6 @@ Partial Friend Class PrideTor
 
     End Interface
 
-    ''' <summary>
-    ''' Exposes the grid controls of a form, typed as plain Controls.
-    ''' </summary>
     Friend Interface ISerialize
 
         Property Changed As Boolean
@@ -623,6 +620,9 @@ Partial Friend Class PrideTor
 
     End Interface
 
+    ''' <summary>
+    ''' Exposes the grid controls of a form, typed as plain Controls.
+    ''' </summary>
     Friend Interface IFormSize
 
         ReadOnly Property FlexGrids As Windows.Forms.Control()

@@ -225,12 +225,12 @@ Partial Class PrideTor
     ''' keine zusätzliche Whitespaces hinzugefügt, Kommentare werden ignoriert.
     ''' </summary>
     Friend Class IniFileShared
-        'Datei
-        Private _coll As New Collection
         ''' <summary>
         ''' The collection tree in _coll maps each section name to a section collection whose item 1
         ''' is the section header and items 2 onward are entry collections of key and value.
         ''' </summary>
+        Private _coll As New Collection
+        'Datei
         Private _File As File
         ''' <summary>
         ''' _content holds the file text as last read or built; Save writes it back unchanged when

@@ -109,7 +109,7 @@ Friend Partial Class PrideTor
 
         End Function
         ''' <summary>
-        ''' Fills a buffer of WM_KEYDOWN null characters and lets GetClassNameA write into it. It
+        ''' Fills a buffer of 256 null characters and lets GetClassNameA write into it. It
         ''' keeps only the first lRst characters, the count the call reports, so the trailing nulls
         ''' are dropped. A zero count, including on failure, gives "".
         ''' </summary>
@@ -118,8 +118,8 @@ Friend Partial Class PrideTor
             Dim lRst As Integer
             Dim sClassName As String
 
-            sClassName = New String(Chr(0), WM_KEYDOWN)
-            lRst = GetClassNameA(lHwnd, sClassName, WM_KEYDOWN)
+            sClassName = New String(Chr(0), 256)
+            lRst = GetClassNameA(lHwnd, sClassName, 256)
             If lRst > 0 Then
                 Return sClassName.Substring(0, lRst)
             End If
@@ -266,7 +266,7 @@ Friend Partial Class PrideTor
 
         End Function
         ''' <summary>
-        ''' Works like GetClassName, with the same WM_KEYDOWN-sized buffer, so text longer than that
+        ''' Works like GetClassName, with the same 256-character buffer, so text longer than that
         ''' buffer comes back cut short. Use GetText when the full text of a control is needed.
         ''' </summary>
         Friend Shared Function GetWindowText(ByVal lHwnd As Integer) As String
@@ -274,8 +274,8 @@ Friend Partial Class PrideTor
             Dim lRst As Integer
             Dim sWinText As String
 
-            sWinText = New String(Chr(0), WM_KEYDOWN)
-            lRst = GetWindowTextA(lHwnd, sWinText, WM_KEYDOWN)
+            sWinText = New String(Chr(0), 256)
+            lRst = GetWindowTextA(lHwnd, sWinText, 256)
             If lRst > 0 Then
                 Return sWinText.Substring(0, lRst)
             End If
